@@ -1,0 +1,381 @@
+Imports System.Data
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports System.Web.UI.HtmlControls
+Imports System.Linq
+
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports System.Web.Services
+
+Partial Class LabResult_SampleCollection
+    Inherits System.Web.UI.Page
+
+    Protected Sub btSave_Click(sender As Object, e As EventArgs) Handles btSave.Click
+        GenerateSampleNumber()
+    End Sub
+
+    Private Sub GenerateSampleNumber()
+
+        Dim objBLL As New SampleCollectionBLL
+        Try
+
+            If ValidatePage() Then
+
+                Dim result As Boolean
+                Dim ResultCount As Integer
+
+                Dim objDto As SampleCollectionDto
+                Dim objlistDto As New List(Of SampleCollectionDto)
+
+                Dim tbl As DataTable
+                Dim tblOutletName As DataTable
+                Dim Nscode As String
+
+                If GroupWiseView = "N" Then
+
+                    Dim divCaption As New Table
+                    divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+
+                    tbl = CType(ViewState("HeaderTable"), DataTable)
+
+                    If IsNothing(tbl) Then
+                        _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
+                        Exit Sub
+                    End If
+
+                    Dim chk5 As HtmlInputCheckBox
+
+
+                    Dim TotalCount As Double = Val(ViewState("TotalCount"))
+
+                    For i As Integer = 1 To TotalCount - 1
+
+                        objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
+
+                        chk5 = New HtmlInputCheckBox
+                        chk5 = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+
+                        If chk5.Checked = True Then
+
+                            objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                            objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                            objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                            objDto.SubPdCode = DirectCast(divCaption.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value
+
+                            objDto.UserCode = Session("UserCode").ToString().Trim()
+                            objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
+
+                            objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                            objDto.BillCnt = DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value
+                            objDto.Marked = "Y"
+                            If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                                objDto.OutsideTest = "Y"
+                                objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                            Else
+                                objDto.OutsideTest = "N"
+                                objDto.OutsideTestRemarks = ""
+
+                            End If
+
+                            If DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim().Length <= 0 Or DirectCast(divCaption.FindControl("txtlocation_" & i), HtmlInputText).Value.Trim().Length <= 0 Then
+                                _genFn.RunScript(Me, "ShowError('Warning','Test location cannot be blank ');", True)
+                                DirectCast(divCaption.FindControl("txtlocation_" & i), HtmlInputText).Focus()
+                                Exit Sub
+                            Else
+                                objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+                            End If
+
+                            objDto.UserDomainName = Environment.UserDomainName
+                            objDto.MachineName = _genFn.GetClientIPAddress()
+                            objDto.AppName = "LR"
+
+                            Select Case SampNoGenType
+
+                                Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
+
+                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    ElseIf DirectCast(divCaption.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    End If
+
+                                    Exit Select
+
+                                Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
+
+                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    ElseIf DirectCast(divCaption.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then   '''''''''' IF PRO GROUP CODE IS EMPTY ITEM
+                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim()
+                                    End If
+
+                                    Exit Select
+
+                                Case Else
+
+                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+
+                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+
+                                    End If
+
+                                    Exit Select
+
+                            End Select
+
+                            objlistDto.Add(objDto)
+
+
+                        End If
+
+                    Next
+                Else
+                    tblOutletName = New DataTable
+                    Nscode = hdnNSCode.Value.ToString()
+                    tblOutletName = objBLL.GetBillDetailsByBillNos(hidbillno.Value, hidbmcslno.Value, Session("HoCode").ToString().Trim(), hdnNSCode.Value.ToString().TrimEnd(","c), "Y")
+                    Dim divCaption As New Table
+                    divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+                    tbl = CType(ViewState("HeaderTable"), DataTable)
+                    If IsNothing(tbl) Then
+                        _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
+                        Exit Sub
+                    End If
+                    Dim chk5 As HtmlInputCheckBox
+                    Dim TotalCount As Double = Val(ViewState("TotalCount"))
+                    For i As Integer = 1 To TotalCount - 1
+                        chk5 = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+                        If (chk5.Checked = True) Then
+
+                            If (CType(divCaption.FindControl("hdnsbgrptest_" & i), HtmlInputHidden).Value = "Y") Then
+                                Dim dr As DataRow
+                                For Each dr In tblOutletName.Select("[TSC_MAIN_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidpdcodemn_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_CNT]='" & DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value & "'")
+                                    objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
+                                    objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                                    objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                                    objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                                    objDto.SubPdCode = dr("TSC_PDCODESUB")
+
+                                    objDto.UserCode = Session("UserCode").ToString().Trim()
+                                    objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
+
+                                    objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                                    objDto.BillCnt = dr("BMC_CNT")
+                                    If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                                        objDto.OutsideTest = "Y"
+                                        objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                                    Else
+                                        objDto.OutsideTest = "N"
+                                        objDto.OutsideTestRemarks = ""
+
+                                    End If
+                                    objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+
+                                    objDto.UserDomainName = Environment.UserDomainName
+                                    objDto.MachineName = _genFn.GetClientIPAddress()
+                                    objDto.AppName = "LR"
+                                    Select Case SampNoGenType
+                                        Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
+                                            Dim samplech As String
+                                            samplech = ""
+                                            Dim pdbarch As String
+                                            pdbarch = ""
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If Not IsDBNull(dr("SMC_SAMPLECHAR")) Then
+                                                pdbarch = CStr(dr("SMC_SAMPLECHAR"))
+                                            End If
+
+                                            If samplech.Trim.Length > 0 Then
+                                                objDto.SampleNogenerationChar = samplech.Trim()
+                                            ElseIf pdbarch.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            End If
+                                        Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
+                                            Dim pdbarch As String
+                                            pdbarch = ""
+                                            Dim samplech As String
+                                            samplech = ""
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If Not IsDBNull(dr("PG_SAMPCH")) Then
+                                                samplech = CStr(dr("PG_SAMPCH"))
+                                            End If
+                                            If pdbarch.Trim.Length > 0 Then
+                                                objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            ElseIf samplech.Trim.Length > 0 Then   '''''''''' IF PRO GROUP CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = samplech.Trim()
+                                            End If
+                                        Case Else
+                                            Dim samplech As String
+                                            samplech = ""
+
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If samplech.Trim.Length > 0 Then
+
+                                                objDto.SampleNogenerationChar = dr("PDC_BARCODECHAR").Trim()
+
+                                            End If
+                                    End Select
+                                    objlistDto.Add(objDto)
+                                Next
+                            Else
+                                Dim dr As DataRow
+                                For Each dr In tblOutletName.Select("[TSC_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_CNT]='" & DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value & "'")
+                                    objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
+                                    objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                                    objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                                    objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                                    objDto.SubPdCode = dr("TSC_PDCODESUB")
+
+                                    objDto.UserCode = Session("UserCode").ToString().Trim()
+                                    objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
+
+                                    objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                                    objDto.BillCnt = dr("BMC_CNT")
+                                    If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                                        objDto.OutsideTest = "Y"
+                                        objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                                    Else
+                                        objDto.OutsideTest = "N"
+                                        objDto.OutsideTestRemarks = ""
+
+                                    End If
+                                    objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+
+                                    objDto.UserDomainName = Environment.UserDomainName
+                                    objDto.MachineName = _genFn.GetClientIPAddress()
+                                    objDto.AppName = "LR"
+                                    Select Case SampNoGenType
+                                        Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
+                                            Dim samplech As String
+                                            samplech = ""
+                                            Dim pdbarch As String
+                                            pdbarch = ""
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If Not IsDBNull(dr("SMC_SAMPLECHAR")) Then
+                                                pdbarch = CStr(dr("SMC_SAMPLECHAR"))
+                                            End If
+
+                                            If samplech.Trim.Length > 0 Then
+                                                objDto.SampleNogenerationChar = samplech.Trim()
+                                            ElseIf pdbarch.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            End If
+                                        Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
+                                            Dim pdbarch As String
+                                            pdbarch = ""
+                                            Dim samplech As String
+                                            samplech = ""
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If Not IsDBNull(dr("PG_SAMPCH")) Then
+                                                samplech = CStr(dr("PG_SAMPCH"))
+                                            End If
+                                            If pdbarch.Trim.Length > 0 Then
+                                                objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            ElseIf samplech.Trim.Length > 0 Then   '''''''''' IF PRO GROUP CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = samplech.Trim()
+                                            End If
+                                        Case Else
+                                            Dim samplech As String
+                                            samplech = ""
+
+                                            If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
+                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                            End If
+
+                                            If samplech.Trim.Length > 0 Then
+
+                                                objDto.SampleNogenerationChar = dr("PDC_BARCODECHAR").Trim()
+
+                                            End If
+                                    End Select
+                                    objlistDto.Add(objDto)
+                                Next
+                            End If
+
+                        End If
+                    Next
+                End If
+                ResultCount = (From a In objlistDto
+                               Select Slno = a.BillNo, a.BillCnt Distinct).Count
+                If objlistDto.Count > ResultCount Then
+                    _genFn.RunScript(Me, "ShowError('Warning','Cannot generate Sample number. There are duplicate procedures selected for sample generation')", False)
+                    _genFn.RunScript(Me, "$('#divExpTime').hide();", True)
+                    btnTempButton.Disabled = False
+                    Exit Sub
+                End If
+                result = objBLL.GenerateMutliSampleNumber(objlistDto)
+
+                If result = True Then
+                    _genFn.RunScript(Me, "ShowError('Info','Sample number generated successfully')", False)
+                    GetBillDetailsByBillNo(hidbillno.Value, hidbmcslno.Value, hdnNSCode.Value.ToString().TrimEnd(","c))
+                    btdummy_ServerClick(Nothing, Nothing)
+
+                    LoadSampleCollectionGrid(hidbmcslno.Value)
+                    LoadDataForAcceptance(hidbmcslno.Value, LabOutlet)
+                    displayExpDeliveryTime()
+
+                    hdnSlno.Value = "T"
+
+                Else
+                    _genFn.RunScript(Me, "ShowError('Error','Sample number not generated')", False)
+                    _genFn.RunScript(Me, "$('#divExpTime').hide();", True)
+                    btnTempButton.Disabled = False
+                End If
+
+            End If
+
+        Catch ex As Exception
+            _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+
+        End Try
+    End Sub
+
+    Private Function ValidatePage() As Boolean
+        Dim empty As New ArrayList
+        Dim tbl As DataTable
+        Dim divCaption As New Table
+        divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+        tbl = CType(ViewState("HeaderTable"), DataTable)
+        If IsNothing(tbl) Then
+            _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
+            Exit Function
+        End If
+        Dim chk As HtmlInputCheckBox
+
+        Dim TotalCount As Double = Val(ViewState("TotalCount"))
+
+        For i As Integer = 1 To TotalCount - 1
+
+            chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+
+            If (chk.Checked = False) Then
+                empty.Add(1)
+            End If
+        Next
+        If (empty.Count = TotalCount - 1) Then
+            _genFn.RunScript(Me, "ShowError('Error','Please select a procedure')", False)
+            Return False
+
+        Else
+            Return True
+        End If
+    End Function
+
+
+End Class
