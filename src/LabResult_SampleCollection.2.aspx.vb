@@ -270,8 +270,8 @@ Partial Public Class LabResult_SampleCollection
             sb = "<ul style='padding:0px;margin-top:0px;min-width:230px !important'><span style=""line-height: 18px;margin-left:0px;width:100%;box-sizing:border-box;margin-top: 0px;"" class='DocSelTitle'><input type='checkbox' id='ChkAll' runat='server' style='float: left;margin-right: 19px;'/>Change Procedure Groups</span> <img id='imgNurseClose' src='../Img/whiteclose.png' title='Close' class='BoxClose' style='background: rgb(100, 93, 93);opacity: unset;width: 14px;background: rgb(211, 71, 27);top:6px; height: 14px;padding:3px;margin-right: 0px;margin-top:18px;'>"
             sb = sb & "<div style='width:100%;box-sizing:border-box;max-height:265px;margin-bottom:5px;overflow-y:auto'>"
             For Each rw In dtGroups.Select("", "PGC_DESC")
-                If hdnNSCode.Value <> "" Then
-                    If hdnNSCode.Value.Contains(rw("PG_CODE").ToString) Then
+                If selectedNursinstns <> "" Then
+                    If selectedNursinstns.Contains(rw("PG_CODE").ToString) Then
                         activeInActive = " class='Active' "
                         ckecked = " checked='checked' "
                     Else
@@ -351,8 +351,8 @@ Partial Public Class LabResult_SampleCollection
             sb = "<ul style='padding:0px;margin-top:0px;min-width:230px !important'><span style=""line-height: 18px;margin-left:0px;width:100%;box-sizing:border-box;margin-top: 0px;"" class='DocSelTitle'><input type='checkbox' id='ChkNAll' runat='server' style='float: left;margin-right: 19px;'/>Change Nursing Stations</span> <img id='imgNClose' src='../Img/whiteclose.png' title='Close' class='BoxClose' style='background: rgb(100, 93, 93);opacity: unset;width: 14px;background: rgb(211, 71, 27);top:6px; height: 14px;padding:3px;margin-right: 0px;margin-top:18px;'>"
             sb = sb & "<div style='width:100%;box-sizing:border-box;max-height:265px;margin-bottom:5px;overflow-y:auto'>"
             For Each rw In objnurseStations.Select("", "NSC_DESC")
-                If Me.hidNurSations.Value <> "" Then
-                    If Me.hidNurSations.Value.Contains(rw("NS_CODE").ToString) Then
+                If selectedNursinstns <> "" Then
+                    If selectedNursinstns.Contains(rw("NS_CODE").ToString) Then
                         activeInActive = " class='Active' "
                         ckecked = " checked='checked' "
                     Else

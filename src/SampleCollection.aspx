@@ -1,9 +1,9 @@
-<%@ Page Language="VB" MasterPageFile="~/LabResult/LabResultHome.master" AutoEventWireup="false" CodeFile="SampleCollection.aspx.vb" Inherits="LabResult_SampleCollection" Title="" %>
+<%@ Page Language="VB" MasterPageFile="~/LabResult/LabResultHome.master" AutoEventWireup="false" CodeBehind="SampleCollection.aspx.vb" Inherits="LabResult_SampleCollection" Title="" %>
 
 <asp:Content ContentPlaceHolderID="MasterHead" runat="Server">    
-      <script type="text/javascript">var WorkListRequired=<%=WorkListRequired %>;</script>    
-      <script type="text/javascript">var BarCodePopup=<%=BarCodePopup %>;</script>    
-      <script type="text/javascript">var AuthReq=<%=AuthReq %>;</script>    
+      <script type="text/javascript">var WorkListRequired='<%=WorkListRequired %>';</script>    
+      <script type="text/javascript">var BarCodePopup='<%=BarCodePopup %>';</script>    
+      <script type="text/javascript">var AuthReq='<%=AuthReq %>';</script>    
    
 <style type="text/css">
 .maininfo span {
