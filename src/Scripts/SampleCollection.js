@@ -240,8 +240,10 @@ $(document)
         if (e.target === this) { togglePopup(e, ctl('divNurseStationSel')); }
     })
     .on('click', '.divNurseStationSel li a', function (e) {
+        if ($(e.target).is('input')) { return; }
         e.preventDefault();
-        if (!$(e.target).is('input')) { var box = $(this).find('input'); box.prop('checked', !box.prop('checked')); }
+        var box = $(this).find('input');
+        box.prop('checked', !box.prop('checked'));
     })
     .on('click', '#ChkAll, #ChkNAll', function () {
         $(this).closest('.divNurseStationSel').find('li input:checkbox').prop('checked', this.checked);
