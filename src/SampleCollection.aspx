@@ -353,7 +353,7 @@
                                     height: 27px; width: 100px; display: none;"
                                     value="Delete" />
                             </div>
-                            <div id="divExpTime" runat="server" style="width: 23%; float: right; height: 32px;
+                            <div id="divExpTime" runat="server" ClientIDMode="Static" style="width: 23%; float: right; height: 32px;
                                 background-color: rgba(255, 165, 0, 0.94); position: relative; margin-top: -34px;
                                 margin-right: 27px; padding: 3px; text-align: left; display: none;">
                                 <span id="Span1" runat="server" style="">

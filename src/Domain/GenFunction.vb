@@ -14,9 +14,10 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Sub
 
         ''' <summary>Runs the script in the browser after this request, a partial postback included. The flag
-        ''' does not change that: both values register the text as script.</summary>
+        ''' does not change that: both values register the text as script. Mono writes the scripts of a request
+        ''' into one block, so each ends with a semicolon.</summary>
         Public Sub RunScript(ByVal page As Page, ByVal script As String, ByVal flag As Boolean)
-            ScriptManager.RegisterStartupScript(page, page.GetType(), Guid.NewGuid().ToString("N"), script, True)
+            ScriptManager.RegisterStartupScript(page, page.GetType(), Guid.NewGuid().ToString("N"), script & ";", True)
         End Sub
 
         ''' <summary>Appends the message and the exception to the application's log file.</summary>

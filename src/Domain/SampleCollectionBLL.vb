@@ -67,7 +67,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The collected lines of those bills.</summary>
         Public Function GetMutliSampleCollectionData(ByVal bmcSlnos As String) As DataTable
-            Return Db.Query(CollectedLines & "ORDER BY sc.bmc_slno, sc.bmc_cnt", Db.Values(bmcSlnos))
+            Return Db.Query(CollectedLines & "ORDER BY sc.bmc_slno, sc.bmc_cnt", CObj(Db.Values(bmcSlnos)))
         End Function
 
         ''' <summary>The collected lines of those bills bound for the outlet and not yet accepted.</summary>

@@ -2,7 +2,8 @@
 // and the handlers of its buttons, count boxes and pop-up lists.
 var CP = 'DoctorContentPlaceHolder_';
 
-function ctl(id) { return $('#' + CP + id); }
+// The page's own controls carry the placeholder's prefix; those that DrawTest adds may not.
+function ctl(id) { var el = $('#' + CP + id); return el.length ? el : $('#' + id); }
 
 // The dashboard fills the window.
 function SetHeight() {
@@ -11,7 +12,7 @@ function SetHeight() {
 
 // Shows the tests, sample and acceptance areas once a bill's tests are on the page.
 function SetInnerHeight() {
-    var hasTests = $('#' + CP + 'tblBillDetails tr').length > 1;
+    var hasTests = $('[id$=tblBillDetails] tr').length > 1;
     $('#divAccept').toggle(hasTests || $('.AcceptTable tr').length > 0);
     $('#divSample').toggle($('#divSample input[id*=txtSampleNo]').length > 0);
 }
@@ -34,7 +35,7 @@ function DatePickers() {
 // Unticks a generate box whose bill and sub-test already have a ticked box above it.
 function UncheckedDuplicates() {
     var seen = {};
-    $('input[id^=' + CP + 'ChkGenSlno_]:checked').each(function () {
+    $('input[id*=ChkGenSlno_]:checked').each(function () {
         var i = this.id.split('_').pop();
         var key = ctl('hidbmc_slno_' + i).val() + '|' + ctl('hidsubpdcode_' + i).val();
         if (seen[key]) { this.checked = false; } else { seen[key] = true; }
@@ -52,7 +53,7 @@ function ShowError(kind, text) {
 
 // The outside-test box enables its remarks box.
 function enableRemark() {
-    $(document).off('change.remark').on('change.remark', 'input[id^=' + CP + 'chkoutTest_]', function () {
+    $(document).off('change.remark').on('change.remark', 'input[id*=chkoutTest_]', function () {
         ctl('txtRemarks_' + this.id.split('_').pop()).prop('disabled', !this.checked);
     });
 }
@@ -104,7 +105,7 @@ function SingleCollection(img) {
 // Gathers the durations of the ticked tests (D days, H hours, else minutes) and posts Generate.
 function GenerateSample(btn) {
     var durations = [], max = 0;
-    $('input[id^=' + CP + 'ChkGenSlno_]:checked').each(function () {
+    $('input[id*=ChkGenSlno_]:checked').each(function () {
         var text = $.trim($(this).closest('td').next('td').text());
         var m = /^([0-9.]+)\s*(\S*)$/.exec(text);
         if (!m) { return; }
