@@ -262,7 +262,7 @@ Partial Public Class LabResult_SampleCollection
                             drnew("BillRemark") = _currentTable.Rows(jcount)("BillRemark")
                             _tempTable.Rows.Add(drnew)
 
-                        ElseIf tempName = MainName2 Then
+                        ElseIf tempName = _currentTable.Rows(jcount)("BMC_SLNO") & "|" & MainName2 Then
                             Continue For
                         Else
                             drnew("Main") = _currentTable.Rows(jcount)("Main2")
@@ -294,7 +294,7 @@ Partial Public Class LabResult_SampleCollection
                             drnew("BillRemark") = _currentTable.Rows(jcount)("BillRemark")
                             _tempTable.Rows.Add(drnew)
                         End If
-                        tempName = MainName2
+                        tempName = _currentTable.Rows(jcount)("BMC_SLNO") & "|" & MainName2
                     Next
 
                     Dim dv = New DataView(_tempTable)

@@ -83,6 +83,7 @@ Partial Class LabResult_SampleCollection
 
                     For i = 0 To DtBM.Rows.Count - 1
                         Dim ar_Pdcode As New ArrayList
+                        Dim ar_PdScanned As New ArrayList
                         ar_Pdcode.Clear()
                         Dim pdCodeExistCount As Integer = 1
                         Dim trr As New TableRow
@@ -183,7 +184,8 @@ Partial Class LabResult_SampleCollection
                         If Not IsNothing(DtTest) Then
                             For Each Dr As DataRow In DtTest.Rows
                                 If GroupWiseView = "Y" Then
-                                    If Not IsNothing(DtSub) Then
+                                    If Not IsNothing(DtSub) AndAlso Not ar_PdScanned.Contains(Dr("PD_CODE")) Then
+                                        ar_PdScanned.Add(Dr("PD_CODE"))
                                         If DtSub.Rows.Count > 0 Then
 
                                             For Each drRow As DataRow In DtSub.Select("[PD_CODE]='" & Dr("PD_CODE").ToString() & "' AND BMC_SLNO='" & DtBM.Rows(i)("BMC_SLNO").ToString & "'")

@@ -58,7 +58,8 @@ Public Class TestSite
             Dim name As String = If(pairs(i).Contains("$") OrElse pairs(i).StartsWith("__") OrElse path <> "SampleCollection.aspx", pairs(i), "ctl00$DoctorContentPlaceHolder$" & pairs(i))
             If pairs(i + 1) Is Nothing Then form.Remove(name) Else form(name) = pairs(i + 1)
         Next
-        Dim response = client.PostAsync(path, New FormUrlEncodedContent(form)).Result
+        Dim body As String = String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Dim response = client.PostAsync(path, New StringContent(body, Encoding.UTF8, "application/x-www-form-urlencoded")).Result
         Html = response.Content.ReadAsStringAsync().Result
         Return Html
     End Function
@@ -93,6 +94,16 @@ Public Class TestSite
     ''' <summary>The text of the element whose id ends with id.</summary>
     Public Function Text(ByVal id As String) As String
         Return Regex.Match(Html, "id=""(DoctorContentPlaceHolder_)?" & id & """[^>]*>([^<]*)<").Groups(2).Value.Trim()
+    End Function
+
+    ''' <summary>The rows of the tests table as text, each test line followed by its generate box: [x] ticked, [ ] not,
+    ''' [-] disabled.</summary>
+    Public Function TestRows() As String()
+        Dim table As String = Regex.Match(Html, "id=""tblBillDetails"".*?</table>", RegexOptions.Singleline).Value
+        Return Regex.Matches(table, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).Skip(1).Select(
+            Function(row) Regex.Replace(WebUtility.HtmlDecode(Regex.Replace(row.Value, "<[^>]+>", " ")), "\s+", " ").Trim() &
+                If(Not row.Value.Contains("ChkGenSlno_"), "", If(Regex.IsMatch(row.Value, "ChkGenSlno_\d+"" type=""checkbox"" disabled"), " [-]",
+                   If(Regex.IsMatch(row.Value, "ChkGenSlno_\d+"" type=""checkbox"" checked"), " [x]", " [ ]")))).ToArray()
     End Function
 
     Private Shared Function Fields(ByVal page As String) As Dictionary(Of String, String)
