@@ -281,6 +281,7 @@ Partial Public Class LabResult_SampleCollection
                     End If
 
                     For Each dr As DataRow In dtgroup.Rows
+                        samplenodto = New SampleCollectionPrintDto
                         Dim NabChar As String = ""
                         selrow = dt.Select("[SM_CODE]='" & dr("SM_CODE") & "'")
                         ' Joins MAINALIAS of every bill row in the group with commas. For rows

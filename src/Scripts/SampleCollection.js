@@ -10,11 +10,15 @@ function SetHeight() {
     $('#DivContent').css('min-height', Math.max($(window).height() - 90, 300) + 'px');
 }
 
-// Shows the tests, sample and acceptance areas once a bill's tests are on the page.
+// Shows the tests, sample and acceptance areas once a bill's tests are on the page. The server's
+// Style.Remove("display") does not reach the page under Mono, so the buttons and the nursing-station label
+// it would show are shown here.
 function SetInnerHeight() {
-    var hasTests = $('[id$=tblBillDetails] tr').length > 1;
+    var hasTests = $('[id$=tblBillDetails] tr').length > 1, hasSamples = $('#divSample input[id*=txtSampleNo]').length > 0;
     $('#divAccept').toggle(hasTests || $('.AcceptTable tr').length > 0);
-    $('#divSample').toggle($('#divSample input[id*=txtSampleNo]').length > 0);
+    $('#divSample').toggle(hasSamples);
+    $('.eventdelete, .eventbarcode').toggle(hasSamples);
+    ctl('divNStations').toggle(ctl('hidCuripop').val() !== 'O');
 }
 
 // Keeps the bill list's scroll position in hidScrollHeight across postbacks.
