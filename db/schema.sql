@@ -37,7 +37,7 @@ CREATE TABLE bill_test (bmc_slno int NOT NULL REFERENCES bill, bmc_cnt int NOT N
 CREATE TABLE consolidated_bill (opc_slno text PRIMARY KEY, bmc_slno int NOT NULL REFERENCES bill);
 CREATE SEQUENCE sample_no_seq START 1001;
 CREATE TABLE sample_collection (bmc_slno int NOT NULL, bmc_cnt int NOT NULL, smc_tscpdcode text NOT NULL REFERENCES procedure,
-    smc_slno text NOT NULL, smc_date timestamp NOT NULL, smc_marked char(1), smc_user text NOT NULL, smc_outlet text REFERENCES lab_outlet,
+    smc_slno text NOT NULL, smc_date timestamp NOT NULL, smc_marked char(1) NOT NULL DEFAULT 'N', smc_user text NOT NULL, smc_outlet text REFERENCES lab_outlet,
     smc_machine text, smc_accepted char(1) NOT NULL DEFAULT 'N', smc_acceptuser text, smc_acceptdate timestamp,
     wg_code text REFERENCES work_group, smc_worklistno text,
     PRIMARY KEY (bmc_slno, bmc_cnt), FOREIGN KEY (bmc_slno, bmc_cnt) REFERENCES bill_test);

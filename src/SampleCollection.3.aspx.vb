@@ -147,7 +147,7 @@ Partial Public Class LabResult_SampleCollection
             Dim ReslvWgCode As List(Of String) = Data.Where(Function(c)
                                                                 Return c("WorkListNo").ToUpper() = "N"
                                                             End Function).[Select](Function(d)
-                                                                                       Return d("WorkListNo").ToUpper()
+                                                                                       Return d("WorkGroupCode").ToUpper()
                                                                                    End Function).Distinct().ToList()
             Dim objsampbll As New SampleCollectionBLL
             Dim dtWorkNoDetails As DataTable = objsampbll.GetWorkNo(HttpContext.Current.Session("HoCode"), LabOutlet)

@@ -98,7 +98,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                         End If
                         line.SampleNo = numbers(key)
                         If Db.Execute(conn, "INSERT INTO sample_collection (bmc_slno, bmc_cnt, smc_tscpdcode, smc_slno, smc_date, smc_marked, smc_user, smc_outlet, smc_machine) " &
-                                   "SELECT bmc_slno, bmc_cnt, tsc_pdcodesub, @p2, now(), @p3, @p4, @p5, @p6 FROM bill_test WHERE bmc_slno::text = @p0 AND bmc_cnt::text = @p1 AND tsc_pdcodesub = @p7",
+                                   "SELECT bmc_slno, bmc_cnt, tsc_pdcodesub, @p2, now(), coalesce(@p3, 'N'), @p4, @p5, @p6 FROM bill_test WHERE bmc_slno::text = @p0 AND bmc_cnt::text = @p1 AND tsc_pdcodesub = @p7",
                                    line.BillSlno, line.BillCnt, line.SampleNo, line.Marked, line.UserCode, line.DestinationOutlet, line.MachineName, line.SubPdCode) <> 1 Then Return False
                         If Db.Execute(conn, "UPDATE bill_test SET tsc_testoutside = @p2, tsc_testoutsideremarks = @p3 WHERE bmc_slno::text = @p0 AND bmc_cnt::text = @p1",
                                       line.BillSlno, line.BillCnt, line.OutsideTest, line.OutsideTestRemarks) <> 1 Then Return False

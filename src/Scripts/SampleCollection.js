@@ -145,7 +145,8 @@ function padDate(text) {
     return text.replace(/^(\d{1,2})\/(\d{1,2})\//, function (all, d, m) { return ('0' + d).slice(-2) + '/' + ('0' + m).slice(-2) + '/'; });
 }
 
-function rowValue(row, id) { return $.trim(row.find('[id$=_' + id + ']').val() || ''); }
+// A field of a repeater row: its id is ..._id_rowindex.
+function rowValue(row, id) { return $.trim(row.find('[id*=_' + id + '_]').val() || ''); }
 
 function askUser(done) {
     var form = $('<div title="Authorize"><p>User name <input type="text" id="txtAuthUser" /></p><p>Password <input type="password" id="txtAuthPassword" /></p></div>');
@@ -170,7 +171,7 @@ function acceptSamples(user, password) {
                 $.each(data, function (k, item) {
                     if (item.WorkGroupCode === no.Code) {
                         item.LastNo = String(no.LastInt); item.WorkListNo = no.LastNo;
-                        rows.eq(k).find('[id$=_txtworkNo]').val(no.LastNo);
+                        rows.eq(k).find('[id*=_txtworkNo_]').val(no.LastNo);
                     }
                 });
             });
@@ -211,7 +212,7 @@ $(document)
         var data = [];
         $('#divSample input.chkAll:checked').closest('tr').each(function () {
             var row = $(this), slno = rowValue(row, 'hidbmc_slno');
-            var bill = $('.BillDetails input[id$=_hidBillSlno]').filter(function () { return this.value === slno; }).closest('tr');
+            var bill = $('.BillDetails input[id*=_hidBillSlno_]').filter(function () { return this.value === slno; }).closest('tr');
             data.push({ BillSlno: slno, MainPdCode: rowValue(row, 'hidMainpdcode'), SubPdCode: rowValue(row, 'hidsubpdcode'),
                 BillCnt: rowValue(row, 'hidbmccount'), SampleNo: rowValue(row, 'hidSmcSlno'), Remarks: $.trim(row.find('textarea').val()),
                 PatientName: $.trim(bill.find('td[title]').first().attr('title') || ''), PatientID: rowValue(bill, 'hidPatientNo'),
