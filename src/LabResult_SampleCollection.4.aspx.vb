@@ -150,7 +150,7 @@ Partial Class LabResult_SampleCollection
 
                             If (CType(divCaption.FindControl("hdnsbgrptest_" & i), HtmlInputHidden).Value = "Y") Then
                                 Dim dr As DataRow
-                                For Each dr In tblOutletName.Select("[TSC_MAIN_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidpdcodemn_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_CNT]='" & DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value & "'")
+                                For Each dr In tblOutletName.Select("[TSC_MAIN_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidpdcodemn_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "'")
                                     objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
                                     objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
                                     objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value

@@ -28,6 +28,17 @@ Public Class GenerateTests
     End Sub
 
     <Fact>
+    Public Sub InGroupWiseViewATickedSubGroupNumbersEachOfItsSubTests()
+        TestSite.Execute("UPDATE lab_parameter SET lpc_groupwiseview = 'Y'")
+        site.SignIn()
+        site.TickBills("000104")
+        site.Post("SampleCollection.aspx", "btSave", " Generate ")
+        Assert.Contains("ShowError('Info','Sample number generated successfully')", site.Html)
+        Assert.Equal({"SGOT=S1001@LB1", "SGPT=S1001@LB1", "FBS=F1002@LB1"}, Numbers(4))
+        Assert.Equal(3, Regex.Matches(site.Html, "RptSample_ctl\d+_hidSmcSlno_\d+"" type=""hidden"" value=""[SF]100[12]""").Count)
+    End Sub
+
+    <Fact>
     Public Sub NothingTickedAsksForAProcedure()
         site.SignIn()
         site.TickBills("000101")
