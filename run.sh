@@ -63,7 +63,11 @@ echo "Serving http://127.0.0.1:8080/Login.aspx"
 if [ "$mode" = test ]; then
   trap 'pkill -f "fastcgi-mono-server4.*127.0.0.1:9000"; kill "$(cat "$run/nginx.pid")"' EXIT
   dotnet build "$top/tests/Tests.vbproj" -nologo -v q
-  mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" "$top/tests/bin/Tests.dll"
+  set +e
+  mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" "$top/tests/bin/Tests.dll" | tee "$run/tests.log"
+  status=${PIPESTATUS[0]}
+  awk -F'[:,] *' '/Total:/ { print $2 - $4 - $6 - $8 " passed, " $4 + $6 " failed, " $8 " skipped" }' "$run/tests.log"
+  exit "$status"
 else
   wait
 fi
