@@ -20,6 +20,7 @@ Public Class GenerateTests
                       "3 Serum Fasting Blood Sugar Fasting Blood Sugar 2H Red Top [-]"}, site.TestRows())
         Assert.Matches("id=""txtSampleNo_1"" value=""S1001""|value=""S1001""[^>]*id=""txtSampleNo_1""", site.Html)
         Assert.Contains("$('#divExpTime').show();", site.Html)
+        Assert.Contains("<div id=""divExpTime""", site.Html)
         Dim expected As Date = Date.ParseExact(site.Text("lblExpTime"), "ddd, dd-MMM-yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)
         Assert.InRange((expected - Date.Now).TotalMinutes, 238, 241)
         ' The collected and acceptance grids and the label rows follow.
