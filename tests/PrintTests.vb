@@ -54,14 +54,25 @@ Public Class PrintTests
         Dim config As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src", "web.config")
         Dim original As String = IO.File.ReadAllText(config)
         Try
-            IO.File.WriteAllText(config, original.Replace("key=""LabResultBarcodeBasedonSample"" value=""0""", "key=""LabResultBarcodeBasedonSample"" value=""1"""))
-            Threading.Thread.Sleep(1000)
+            WriteConfig(config, original.Replace("key=""LabResultBarcodeBasedonSample"" value=""0""", "key=""LabResultBarcodeBasedonSample"" value=""1"""))
             site.SignIn()
             Dim entry As New Dictionary(Of String, String) From {{"SampleNo", "F1001"}, {"PrintQty", "1"}, {"BmcSlno", "3"}, {"VisNo", "'3'"}, {"sampletype", "SERUM"}}
             Assert.Equal("", site.PageMethod("BarCodePrint", New With {.SubData = {entry}}))
         Finally
-            IO.File.WriteAllText(config, original)
+            WriteConfig(config, original)
         End Try
         Assert.Equal({"F1001|1|38Y|Cash|Male|OP|FBS,PPBS|Dr. Asha Menon", "F1001|1|38Y|Cash|Male|OP|URE|Dr. Asha Menon"}, Labels())
+    End Sub
+
+    ''' <summary>Writes the site's web.config and waits until the site has started again on it, which ends the
+    ''' signed-in session.</summary>
+    Private Sub WriteConfig(ByVal config As String, ByVal text As String)
+        site.SignIn()
+        IO.File.WriteAllText(config & ".new", text)
+        IO.File.Replace(config & ".new", config, Nothing)
+        For i As Integer = 1 To 100
+            Threading.Thread.Sleep(300)
+            If site.Get("SampleCollection.aspx").Contains("name=""txtPassword""") Then Exit Sub
+        Next
     End Sub
 End Class
