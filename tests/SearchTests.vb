@@ -44,6 +44,15 @@ Public Class SearchTests
     End Sub
 
     <Fact>
+    Public Sub APatientTypeNarrowsTheListUntilItsBoxIsEmptied()
+        site.SignIn()
+        site.PostBack("btndummy", "txtserpattype", "STAFF", "hidptype", "STAFF")
+        Assert.Equal({"000103"}, site.BillNumbers())
+        site.PostBack("btndummy", "txtserpattype", "", "hidptype", "STAFF")
+        Assert.Equal({"000101", "000102", "000103", "000104", "000105", "000106", "000107"}, site.BillNumbers())
+    End Sub
+
+    <Fact>
     Public Sub GetCurrentDayBillNarrowsByEachFilter()
         Dim bll As New SampleCollectionBLL
         Dim bills = Function(pt As String, ns As String, pg As String, fromDay As Integer, toDay As Integer, bill As String, name As String, ipop As String, serv As String, mobile As String) _

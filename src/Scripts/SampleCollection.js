@@ -75,7 +75,9 @@ function GetPatientNumber(el) {
     el.value = $.trim(el.value).toUpperCase();
 }
 
+// The Patient Type box searches by the patient-type code typed in it.
 function SearchData() {
+    ctl('hidptype').val($.trim(ctl('txtserpattype').val()));
     ctl('btndummy').click();
 }
 
@@ -201,6 +203,12 @@ function popupOk(popup, field) {
 }
 
 $(document)
+    .on('mouseenter', '.RemarksFlag', function () {
+        var at = $(this).offset();
+        $('#divBillRemark').text($(this).attr('data-value')).css({ position: 'absolute', zIndex: 10, background: '#fff', padding: '2px 4px' }).show()
+            .offset({ top: at.top, left: at.left + $(this).outerWidth() + 4 });
+    })
+    .on('mouseleave', '.RemarksFlag', function () { $('#divBillRemark').hide(); })
     .on('click', '.eventbarcode', function () {
         var call = BarCodePopup === 'Y' ? pageMethod('BarCodePrintGroup', { SubData: ctl('hidbmcslno').val() })
                                         : pageMethod('BarCodePrint', { SubData: barcodeRows() });
