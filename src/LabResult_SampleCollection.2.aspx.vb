@@ -178,7 +178,7 @@ Partial Public Class LabResult_SampleCollection
                 RptBillDetails.DataSource = dtOut
                 RptBillDetails.DataBind()
                 If dtOut.Rows.Count = 1 Then
-                    _genFn.RunScript(Me, "$('#DoctorContentPlaceHolder_RptBillDetails_chkItems_0').click();", True)
+                    _genFn.RunScript(Me, "$('#" & RptBillDetails.Items(0).FindControl("chkItems").ClientID & "').click();", True)
                 End If
 
                 Dim mtchnt, vipCnt, ipCnt, opCnt, emrgCnt, hpCnt As Integer

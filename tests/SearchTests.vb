@@ -29,7 +29,10 @@ Public Class SearchTests
         site.SignIn()
         site.PostBack("btndummy", "txtBillID", "000102")
         Assert.Equal({"000102"}, site.BillNumbers())
-        Assert.Contains("RptBillDetails_chkItems_0').click();", site.Html)
+        ' The one bill is ticked by the id its checkbox really renders.
+        Dim tick = Regex.Match(site.Html, "\$\('#(\w+)'\)\.click\(\);")
+        Assert.True(tick.Success)
+        Assert.Matches("<input [^>]*id=""" & tick.Groups(1).Value & """[^>]*type=""checkbox""", site.Html)
     End Sub
 
     <Fact>
@@ -41,6 +44,7 @@ Public Class SearchTests
         Assert.Equal({"000104"}, site.BillNumbers())
         site.PostBack("btndummy", "Type", "RadAll", "ALL", "radIPMain", "hidCuripop", "I")
         Assert.Equal({"000102", "000104"}, site.BillNumbers())
+        Assert.DoesNotContain("').click();", site.Html)
     End Sub
 
     <Fact>
