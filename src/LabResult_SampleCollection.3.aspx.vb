@@ -27,6 +27,7 @@ Partial Public Class LabResult_SampleCollection
 
     'SHOW THE PLACED PROCEDURE ONTO THE DASHBOARD
     Protected Sub btdummy_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btdummy.ServerClick
+        LoadDetlRep()
 
         Dim BillNos = ""
         Dim BillSlnos As String = ""

@@ -5,6 +5,7 @@ Public Class PickBillTests
     <Fact>
     Public Sub TickingBillsShowsTheirTestLines()
         site.SignIn()
+        site.TickBills("000101")
         site.TickBills("000101", "000103")
         ' The bills come by serial, highest first; a post-test line waits for a sample of its bill.
         Assert.Equal({"Bill# 000103 Patient ID PT000103 - Charles Joseph",
@@ -16,6 +17,9 @@ Public Class PickBillTests
                       "5 Serum Liver Function Test Sgpt 4H Red Top [x]",
                       "6 Serum Fasting Blood Sugar Fasting Blood Sugar 2H Red Top [x]"}, site.TestRows())
         Assert.Matches("id=""txtlocation_4""[^>]*value=""Main Lab""", site.Html)
+        ' Drawn afresh for the bills ticked now: line 1 keeps no value of the grid drawn before.
+        Assert.Matches("id=""hidsubpdcode_1"" type=""hidden"" value=""FBS""", site.Html)
+        Assert.Matches("id=""hidbmc_slno_1"" type=""hidden"" value=""3""", site.Html)
         ' The header carries the patient's last visit and doctor for the allergy image.
         Assert.Contains("data-ptno='PT000103' data-VisitNo='V0001'", site.Html)
         Assert.Contains("data-DoCode='D01'", site.Html)
