@@ -74,7 +74,8 @@ Partial Public Class LabResult_SampleCollection
 
             If pgcode = "" Then
             Else
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [OPIP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [OPIP] ='O' "
@@ -95,7 +96,8 @@ Partial Public Class LabResult_SampleCollection
                     ConCatJoin = " [OPIP] ='O' "
                 End If
             ElseIf radHPSum.Checked = True Then
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [OPIP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [OPIP] ='O' "
@@ -106,7 +108,8 @@ Partial Public Class LabResult_SampleCollection
                     ConCatJoin = " [TSC_URGENT]='H' "
                 End If
             ElseIf radVIPSum.Checked = True Then
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [BMC_IPOP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [BMC_IPOP] ='O' "
@@ -117,7 +120,8 @@ Partial Public Class LabResult_SampleCollection
                     ConCatJoin = " [PTC_PTTYPE]='VI' "
                 End If
             ElseIf RadVVIPSum.Checked = True Then
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [OPIP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [OPIP] ='O' "
@@ -128,7 +132,8 @@ Partial Public Class LabResult_SampleCollection
                     ConCatJoin = " [PTC_PTTYPE]='VV' "
                 End If
             ElseIf radEmerg.Checked = True Then
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [OPIP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [OPIP] ='O' "
@@ -139,7 +144,8 @@ Partial Public Class LabResult_SampleCollection
                     ConCatJoin = " [BMC_ER]='Y' "
                 End If
             Else
-                If IPCount > 0 And OPCount <= 0 Then
+                If ConCatJoin.Trim.Length > 0 Then
+                ElseIf IPCount > 0 And OPCount <= 0 Then
                     ConCatJoin = " [OPIP] ='I' "
                 ElseIf IPCount <= 0 And OPCount > 0 Then
                     ConCatJoin = " [OPIP] ='O' "
@@ -223,7 +229,7 @@ Partial Public Class LabResult_SampleCollection
                     Dim strPatientNo As String = CType(objRep.Items(j).FindControl("hidPatientNo"), HtmlControls.HtmlInputHidden).Value
                     dt = ObjAllergy.RetrieveAsDt(strPatientNo, 50, "D")
                     dtpart = ObjAllergy.RetrieveAsDt(strPatientNo, 50, "X")
-                    If Not IsNothing(dt) And dt.Rows.Count > 0 Or (Not IsNothing(dtpart) And dtpart.Rows.Count > 0) Then
+                    If Not IsNothing(dt) AndAlso dt.Rows.Count > 0 Or (Not IsNothing(dtpart) AndAlso dtpart.Rows.Count > 0) Then
                         objRep.Items(j).FindControl("divAllergy").Visible = True
                     Else
                         objRep.Items(j).FindControl("divAllergy").Visible = False

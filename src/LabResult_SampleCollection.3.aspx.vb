@@ -320,6 +320,7 @@ Partial Public Class LabResult_SampleCollection
         Catch ex As Exception
             logGenFn = New GenFunction
             logGenFn.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFn.RunScript(Me, "ShowError('Warning','Error on loading results ');", True)
         End Try
     End Sub
 

@@ -342,7 +342,8 @@ Partial Class LabResult_SampleCollection
 
         Catch ex As Exception
             _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-
+            _genFn.RunScript(Me, "ShowError('Error','Sample number not generated')", False)
+            btnTempButton.Disabled = False
         End Try
     End Sub
 

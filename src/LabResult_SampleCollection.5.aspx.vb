@@ -99,9 +99,11 @@ Partial Public Class LabResult_SampleCollection
 
 
 
-        With ParObject
-            GrpWiseView = .GroupwiseView
-        End With
+        If Not IsNothing(ParObject) Then
+            With ParObject
+                GrpWiseView = .GroupwiseView
+            End With
+        End If
         Try
 
 
@@ -236,7 +238,7 @@ Partial Public Class LabResult_SampleCollection
         Catch ex As Exception
 
             ObjgenFunc.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
-            BarCodePrintGroup = strErrormsg = ""
+            BarCodePrintGroup = ex.Message
         End Try
     End Function
 

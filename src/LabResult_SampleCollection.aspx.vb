@@ -49,7 +49,7 @@ Partial Public Class LabResult_SampleCollection
             ' The from date is today minus the configured number of days, so a setting of 3 gives
             ' a range from three days ago to today. The invariant culture keeps the dd/MM/yyyy
             ' format with slashes whatever the server culture is.
-            txtFdate.Value = DateTime.Now.AddDays(-LADParameterSett.InterfaceFrmDateBeforeCrnDate).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+            txtFdate.Value = DateTime.Now.AddDays(-If(IsNothing(LADParameterSett), 0, LADParameterSett.InterfaceFrmDateBeforeCrnDate)).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             txtTdate.Value = DateTime.Now.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             ' Procedures are filled only when no nursing station codes were posted in the hidden
             ' field.
@@ -139,6 +139,8 @@ Partial Public Class LabResult_SampleCollection
                             txtPatName.Focus()
                         Case "SR"
                             txtSeriveNo.Focus()
+                        Case Else
+                            txtBillID.Focus()
                     End Select
                 Else
                     txtBillID.Focus()

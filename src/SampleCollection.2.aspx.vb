@@ -131,7 +131,7 @@ Partial Class LabResult_SampleCollection
                         End If
                         Dim PtIPorOP As Object
                         PtIPorOP = DtBM.Rows(i)("BMC_IPOP")
-                        CellHead.Text = "<div style='float:left;'><b>Bill#  </b>" & DtBM.Rows(i)("BM_NO").ToString & " " & "<b>Patient ID </b>" & DtBM.Rows(i)("PT_NO") & " - " & "</div>" & "<div style='max-width:150px;overflow:hidden;text-overflow:ellipsis;float:left;' title='" & DtBM.Rows(i)("PTC_NAME").ToString & "'>" & DtBM.Rows(i)("PTC_NAME").ToString & "</div>"
+                        CellHead.Text = "<div style='float:left;'><b>Bill#  </b>" & DtBM.Rows(i)("BM_NO").ToString & " " & "<b>Patient ID </b>" & AttributeText(DtBM.Rows(i)("PT_NO")) & " - " & "</div>" & "<div style='max-width:150px;overflow:hidden;text-overflow:ellipsis;float:left;' title='" & AttributeText(DtBM.Rows(i)("PTC_NAME")) & "'>" & AttributeText(DtBM.Rows(i)("PTC_NAME")) & "</div>"
                         trr.Controls.Add(CellHead)
 
 
@@ -235,7 +235,7 @@ Partial Class LabResult_SampleCollection
                                 mainDiv.Style.Add("text-overflow", "ellipsis")
                                 mainDiv.Style.Add("overflow", "hidden")
                                 mainDiv.Style.Add("white-space", "nowrap")
-                                mainDiv.InnerHtml = StrConv(Main, VbStrConv.ProperCase)
+                                mainDiv.InnerText = StrConv(Main, VbStrConv.ProperCase)
                                 mainDiv.ID = "lblMain_" & CountSlNo
                                 mainDiv.Attributes.Add("title", Dr("Main").ToString())
 
@@ -301,7 +301,7 @@ Partial Class LabResult_SampleCollection
                                 Else
                                     txtRemarks.Disabled = False
                                 End If
-                                If ChkLabOut.Checked = True Then
+                                If ChkLabOut.Checked = True And ChkLabOut.Disabled = False Then
                                     txtRemarks.Disabled = False
                                 Else
                                     txtRemarks.Disabled = True

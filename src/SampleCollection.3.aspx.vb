@@ -124,7 +124,8 @@ Partial Public Class LabResult_SampleCollection
                 _genFn.RunScript(Me, "PrintPreview('" & UrlPage & "');", False)
             End If
         Catch ex As Exception
-
+            _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFn.RunScript(Me, "ShowError('Error','Print preview could not be opened')", False)
         End Try
 
     End Sub

@@ -168,17 +168,17 @@
                                                 <input runat="server" id="hidBillType" type="hidden" value='<%#Container.DataItem("BillType")%>' />
                                             </td>
                                             <td class="EnableSelection">
-                                                <%#Container.DataItem("PtNo")%>
+                                                <%#HttpUtility.HtmlEncode(Container.DataItem("PtNo"))%>
                                                 <input runat="server" id="hidPatientNo" type="hidden" value='<%#Container.DataItem("PtNo")%>' />
                                             </td>
-                                            <td class="EnableSelection" title='<%#Container.DataItem("PtName")%>' style="max-width: 85px;
+                                            <td class="EnableSelection" title='<%#HttpUtility.HtmlEncode(Container.DataItem("PtName"))%>' style="max-width: 85px;
                                                 text-overflow: ellipsis; overflow: hidden; white-space: nowrap;">
-                                                <%#Container.DataItem("PtName")%>
+                                                <%#HttpUtility.HtmlEncode(Container.DataItem("PtName"))%>
                                             </td>
                                             <td>
                                                 <%#If(Container.DataItem("PTC_PTTYPE") = "VV", "<img src='../Img/vvip.png'  alt='VVIP' title='VVIP' />", If(Container.DataItem("PTC_PTTYPE") = "VI", "<img src='../Img/vip.png'  alt='VIP' title='VIP' />", ""))%>
                                                 <%#If(Container.DataItem("BMC_ER") = "Y", "<img id='imgEmergency' src='../img/emergency.png' style='float: right;height:15px;width:15px;' alt='Emergency img' title='Mark as Emergency' width='12px'>", "")%>
-                                                <div class="InfectionFlag" data-infdisptno='<%#Container.DataItem("PtNo")%>'>
+                                                <div class="InfectionFlag" data-infdisptno='<%#HttpUtility.HtmlEncode(Container.DataItem("PtNo"))%>'>
                                                     <%#If(Container.DataItem("VL_DISEASES") > 0, "<img id='imgalert' class='Vulnerable' src='../img/Diseases.png' alt='alert img' style='height:12px;width:12px;'>", "")%>
                                                     <%#If(Container.DataItem("CN_DISEASES") > 0, "<img id='imgalert' class='Contagious Vulnerable' src='../img/Diseases.png' alt='alert img' style='height:12px;width:12px;'>", "")%>
                                                 </div>
@@ -239,7 +239,7 @@
                                                 <input runat="server" id="hidSlno" type="hidden" value='<%#Container.ItemIndex + 1%>' />
                                             </td>
                                             <td>
-                                                <%#Me.TrimData(Container.DataItem("SUB"))%>
+                                                <%#HttpUtility.HtmlEncode(Me.TrimData(Container.DataItem("SUB")))%>
                                                 <input runat="server" type="hidden" id="hidSubName" value='<%#Container.DataItem("SUB")%>' />
                                             </td>
                                             <td>
@@ -300,7 +300,7 @@
                                                 <input runat="server" id="hidSlno" type="hidden" value='<%#Container.ItemIndex + 1%>' />
                                             </td>
                                             <td>
-                                                <%#Me.TrimData(Container.DataItem("SUB"))%>
+                                                <%#HttpUtility.HtmlEncode(Me.TrimData(Container.DataItem("SUB")))%>
                                                 <input runat="server" type="hidden" id="hidSubName" value='<%#Container.DataItem("SUB")%>' />
                                             </td>
                                             <td>

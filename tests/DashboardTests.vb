@@ -16,6 +16,10 @@ Public Class DashboardTests
         ' Both pop-up lists show every entry checked at first.
         Assert.Equal(3, Regex.Matches(site.Html, "checked='checked'  id=chkProcedure").Count)
         Assert.Equal(2, Regex.Matches(site.Html, "checked='checked'  id=chkNProcedure").Count)
+        ' Without a parameter row for the outlet the page still opens, on today's bills.
+        TestSite.Execute("DELETE FROM lab_parameter")
+        site.SignIn()
+        Assert.Equal(Date.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), Regex.Match(site.Html, "id=""DoctorContentPlaceHolder_txtFdate""[^>]*value=""([^""]*)""").Groups(1).Value)
     End Sub
 
     <Fact>

@@ -24,6 +24,12 @@ Public Class PickBillTests
         Assert.Contains("data-ptno='PT000103' data-VisitNo='V0001'", site.Html)
         Assert.Contains("data-DoCode='D01'", site.Html)
         Assert.DoesNotContain("Consolidate bill", site.Html)
+        ' A patient's name or a test's name stored with markup shows as text, in the bill list and the tests table.
+        TestSite.Execute("UPDATE patient SET ptc_name = '<i>Arun</i>' WHERE pt_no = 'PT000101'; UPDATE procedure SET pdc_desc = '<i>LFT</i>' WHERE pd_code = 'LFT'")
+        site.SignIn()
+        site.TickBills("000101")
+        Assert.DoesNotMatch("(?i)<i>", site.Html)
+        Assert.Contains("&lt;i&gt;Arun&lt;/i&gt;", site.Html)
     End Sub
 
     <Fact>

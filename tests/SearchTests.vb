@@ -54,6 +54,10 @@ Public Class SearchTests
         Assert.Equal({"000103"}, site.BillNumbers())
         site.PostBack("btndummy", "txtserpattype", "", "hidptype", "STAFF")
         Assert.Equal({"000101", "000102", "000103", "000104", "000105", "000106", "000107"}, site.BillNumbers())
+        ' So it does for a user with outpatient rights alone.
+        site.SignIn("opuser", "op123")
+        site.PostBack("btndummy", "txtserpattype", "STAFF", "hidptype", "STAFF")
+        Assert.Equal({"000103"}, site.BillNumbers())
     End Sub
 
     <Fact>
