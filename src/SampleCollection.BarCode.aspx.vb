@@ -23,40 +23,39 @@ Partial Public Class LabResult_SampleCollection
     Public Shared Function BarCodePrint(ByVal SubData As List(Of Dictionary(Of String, String))) As String
 
         Dim BarcodeString As String = ""
-        Dim FNtn As New GenFunction
+        Dim _genFn As New GenFunction
         Dim strMsg As String
-        Dim loutx As String = ""
-        Dim gputx As String = ""
+        Dim LabOutlet As String = ""
+        Dim GrpWiseView As String = ""
 
         ' The lab outlet comes from the session when LbCode is set; otherwise it is looked up from
         ' HoCode, which must be in the session.
         If IsNothing(HttpContext.Current.Session("LbCode")) Then
-            loutx = (New LabResultBLL()).GetLabOutLet(HttpContext.Current.Session("HoCode").ToString().Trim()).Trim()
+            LabOutlet = (New LabResultBLL()).GetLabOutLet(HttpContext.Current.Session("HoCode").ToString().Trim()).Trim()
         Else
-            loutx = HttpContext.Current.Session("LbCode").ToString()
+            LabOutlet = HttpContext.Current.Session("LbCode").ToString()
         End If
-        Dim lpram = (New LabResultBLL()).GetLabParameter(HttpContext.Current.Session("HoCode"), loutx)
-        gputx = lpram.GroupwiseView()
+        Dim labParameter = (New LabResultBLL()).GetLabParameter(HttpContext.Current.Session("HoCode"), LabOutlet)
+        GrpWiseView = labParameter.GroupwiseView
 
-        Dim blindidx As Integer = 0
+        Dim barcodeBasedOnSample As Integer = 0
 
         ' A missing key converts to 0, which makes one label per submitted sample the default. Any
         ' other number gives one label per sample group (SM_CODE) of the bill. A non-numeric value
         ' fails the conversion.
-        blindidx = ConfigurationManager.AppSettings("LabResultBarcodeBasedonSample")
-        If IsNothing(blindidx) = True Then
-            blindidx = 0
+        barcodeBasedOnSample = ConfigurationManager.AppSettings("LabResultBarcodeBasedonSample")
+        If IsNothing(barcodeBasedOnSample) = True Then
+            barcodeBasedOnSample = 0
         End If
         Dim sampleList As New List(Of SampleCollectionPrintDto)
-        If blindidx = 0 Then
+        If barcodeBasedOnSample = 0 Then
             ' Only the first distinct non-empty VisNo is used for the bill lookup, so every entry
             ' in SubData is taken to belong to that one bill. At least one entry needs a non-empty
-            ' VisNo, or l(0) throws.
-            Dim l = (From m In SubData
+            ' VisNo, or visNos(0) throws.
+            Dim visNos = (From m In SubData
                            Where Not (m.Item("VisNo")).Equals("")
                            Select (m.Item("VisNo"))).Distinct().ToList()
-            Dim dt As New DataTable
-            dt = (New SampleCollectionBLL()).GetBillDetailsByBillNos("", l(0).ToString() _
+            Dim dt As DataTable = (New SampleCollectionBLL()).GetBillDetailsByBillNos("", visNos(0) _
                                                                   , HttpContext.Current.Session("HoCode").ToString().Trim(), "", "N")
             ' When the bill has no rows, nothing is added, but the save below still runs with an
             ' empty list.
@@ -171,7 +170,7 @@ Partial Public Class LabResult_SampleCollection
                     samplenodto.SampleChar = dtsample.Rows(0)("PGC_ALIAS").ToString() & Sbarcode
                     ' The sample date is formatted and read back with the same "dd/MM/yyyy hh:mm
                     ' tt" pattern. Change both together.
-                    FNtn.ConvertToDate(FNtn.GetDateString(dtsample.Rows(0)("SMC_DATE").ToString(), "dd/MM/yyyy hh:mm tt"), samplenodto.SampleDate, "dd/MM/yyyy hh:mm tt")
+                    _genFn.ConvertToDate(_genFn.GetDateString(dtsample.Rows(0)("SMC_DATE").ToString(), "dd/MM/yyyy hh:mm tt"), samplenodto.SampleDate, "dd/MM/yyyy hh:mm tt")
                     samplenodto.ServiceNo = servicenumber
                     samplenodto.DocName = doctorname
                     samplenodto.bmcslno = dtsample.Rows(0)("BMC_SLNO").ToString()
@@ -188,11 +187,10 @@ Partial Public Class LabResult_SampleCollection
                 BarcodeString = ""
             End If
         Else
-            Dim l = (From m In SubData
+            Dim visNos = (From m In SubData
                            Where Not (m.Item("VisNo")).Equals("")
                            Select (m.Item("VisNo"))).Distinct().ToList()
-            Dim dt As New DataTable
-            dt = (New SampleCollectionBLL()).GetBillDetailsByBillNos("", l(0).ToString() _
+            Dim dt As DataTable = (New SampleCollectionBLL()).GetBillDetailsByBillNos("", visNos(0) _
                                                                   , HttpContext.Current.Session("HoCode").ToString().Trim(), "", "N")
             If dt.Rows.Count > 0 Then
                 Dim dv As New DataView(dt)
@@ -282,14 +280,14 @@ Partial Public Class LabResult_SampleCollection
 
                     For Each dr As DataRow In dtgroup.Rows
                         samplenodto = New SampleCollectionPrintDto
-                        Dim NabChar As String = ""
+                        Dim mainAliases As String = ""
                         selrow = dt.Select("[SM_CODE]='" & dr("SM_CODE") & "'")
                         ' Joins MAINALIAS of every bill row in the group with commas. For rows
                         ' with aliases A and B this gives "A,B,", and the trim below leaves "A,B".
                         For Each rows2 As DataRow In selrow
-                            NabChar = NabChar & rows2("MAINALIAS") & ","
+                            mainAliases = mainAliases & rows2("MAINALIAS") & ","
                         Next
-                        NabChar = NabChar.TrimEnd(","c)
+                        mainAliases = mainAliases.TrimEnd(","c)
                         samplenodto.Age = age
                         samplenodto.BillType = billtype
                         samplenodto.Gender = gendval
@@ -300,8 +298,8 @@ Partial Public Class LabResult_SampleCollection
                         samplenodto.Bilno = dtsample.Rows(0)("BM_NO").ToString()
                         samplenodto.UserCode = HttpContext.Current.Session("UserCode").ToString().Trim()
                         samplenodto.PType = patienttype
-                        samplenodto.SampleChar = NabChar
-                        FNtn.ConvertToDate(FNtn.GetDateString(dtsample.Rows(0)("SMC_DATE").ToString(), "dd/MM/yyyy hh:mm tt"), samplenodto.SampleDate, "dd/MM/yyyy hh:mm tt")
+                        samplenodto.SampleChar = mainAliases
+                        _genFn.ConvertToDate(_genFn.GetDateString(dtsample.Rows(0)("SMC_DATE").ToString(), "dd/MM/yyyy hh:mm tt"), samplenodto.SampleDate, "dd/MM/yyyy hh:mm tt")
                         samplenodto.ServiceNo = servicenumber
                         samplenodto.DocName = doctorname
                         samplenodto.bmcslno = dtsample.Rows(0)("BMC_SLNO").ToString()

@@ -44,10 +44,10 @@ Partial Public Class LabResult_SampleCollection
     End Sub
     Private Sub LoadDataForAcceptance(bmcslno As String, Outlet As String)
         Dim objSampleCol As New SampleCollectionBLL
-        Dim dtHistpry As DataTable = objSampleCol.GetMultiSampleCollectionDataForAcceptance(bmcslno, LabOutlet, Session("HoCode"))
-        If Not IsNothing(dtHistpry) Then
-            If dtHistpry.Rows.Count > 0 Then
-                RptAccept.DataSource = dtHistpry
+        Dim dtAcceptance As DataTable = objSampleCol.GetMultiSampleCollectionDataForAcceptance(bmcslno, LabOutlet, Session("HoCode"))
+        If Not IsNothing(dtAcceptance) Then
+            If dtAcceptance.Rows.Count > 0 Then
+                RptAccept.DataSource = dtAcceptance
                 RptAccept.DataBind()
                 btnAccept.Attributes.Remove("disabled")
             Else
@@ -71,7 +71,6 @@ Partial Public Class LabResult_SampleCollection
         Dim aexpDeliveryTime As Date
         Dim aMaxDuration As Integer = 0
         If Not IsDBNull(hdnmaxduration.Value.Trim()) And hdnmaxduration.Value.Trim() <> "-Infinity" And hdnmaxduration.Value.Trim() <> "0" Then
-            Dim expval As String = hdnmaxduration.Value
             aMaxDuration = Val(hdnmaxduration.Value) 'Mins
             aexpDeliveryTime = DateTime.Now.AddMinutes(aMaxDuration)
             _genFn.RunScript(Me, "$('#divExpTime').show();", True)
@@ -132,11 +131,6 @@ Partial Public Class LabResult_SampleCollection
 
     <WebMethod()>
     Public Shared Function GenerateWorkNo(Data As List(Of Dictionary(Of String, String))) As List(Of Dictionary(Of String, String))
-        Dim dt As New DataTable
-
-        dt.Columns.Add("LastNo")
-
-        dt.Columns.Add("WGCode")
         Dim _genFn As New GenFunction
         Try
             Dim objlab As New LabResultBLL
@@ -163,11 +157,9 @@ Partial Public Class LabResult_SampleCollection
                         Dim stchar As Object = lastno(0)("WGC_STARTCHAR")
                         Dim lstVal As Object = lastno(0)("WGN_LASTNO")
 
-                        Dim dr As DataRow = dt.NewRow()
+                        Dim nextWorkNo As Object = stchar & lstVal + 1
 
-                        Dim sum As Object = stchar & lstVal + 1
-
-                        Retdata.Add("LastNo", sum)
+                        Retdata.Add("LastNo", nextWorkNo)
                         Retdata.Add("Code", ReslvWgCode(i))
                         Retdata.Add("LastInt", lstVal + 1)
                         Responsedata.Add(Retdata)
@@ -204,7 +196,7 @@ Partial Public Class LabResult_SampleCollection
     Public Shared Function UpdateAccept(Data As List(Of Dictionary(Of String, String)), Worklist As String) As String
         Dim _genFn As New GenFunction
         Dim _userlevelBuss As New UserProfileBLL()
-        Dim UserRights As New UserRightsDto
+        Dim UserRights As UserRightsDto
         Dim Result As String = ""
         Try
             Dim UserCode As String = ""

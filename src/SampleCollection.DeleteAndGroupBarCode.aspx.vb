@@ -27,26 +27,26 @@ Partial Public Class LabResult_SampleCollection
             ' gets "Failure".
             For Each Dict As Dictionary(Of String, String) In Data
                 Dim SampleDto As New Core.SampleCollectionDto
-                SampleDto.BillSlno = Dict.Item("BillSlno").Trim.ToString
-                SampleDto.MainPdCode = Dict.Item("MainPdCode").Trim.ToString
-                SampleDto.SubPdCode = Dict.Item("SubPdCode").Trim.ToString
+                SampleDto.BillSlno = Dict.Item("BillSlno").Trim
+                SampleDto.MainPdCode = Dict.Item("MainPdCode").Trim
+                SampleDto.SubPdCode = Dict.Item("SubPdCode").Trim
                 SampleDto.UserCode = System.Web.HttpContext.Current.Session("UserCode").ToString.Trim
                 SampleDto.MultiHospitalCode = System.Web.HttpContext.Current.Session("HoCode").ToString.Trim
-                SampleDto.BillCnt = Dict.Item("BillCnt").Trim.ToString
-                SampleDto.SampleNo = Dict.Item("SampleNo").Trim.ToString
+                SampleDto.BillCnt = Dict.Item("BillCnt").Trim
+                SampleDto.SampleNo = Dict.Item("SampleNo").Trim
                 ' These are the server process account values, not the browser user's.
                 SampleDto.UserName = Environment.UserName
                 SampleDto.UserDomainName = Environment.UserDomainName
                 ' The machine field holds the client IP address rather than a host name.
                 SampleDto.MachineName = objgen.GetClientIPAddress
-                SampleDto.Remarks = Dict.Item("Remarks").Trim.ToString
-                SampleDto.PatientName = Dict.Item("PatientName").Trim.ToString
-                SampleDto.PatientID = Dict.Item("PatientID").Trim.ToString
+                SampleDto.Remarks = Dict.Item("Remarks").Trim
+                SampleDto.PatientName = Dict.Item("PatientName").Trim
+                SampleDto.PatientID = Dict.Item("PatientID").Trim
                 ' The incoming Sampledate text must match this 12-hour pattern with seconds and
                 ' AM/PM.
-                objgen.ConvertToDate(Dict.Item("Sampledate").Trim.ToString, SampleDto.Sampledate, "dd/MM/yyyy hh:mm:ss tt")
+                objgen.ConvertToDate(Dict.Item("Sampledate").Trim, SampleDto.Sampledate, "dd/MM/yyyy hh:mm:ss tt")
                 SampleDto.AppName = "Lab Result " & AssemblyInfo.GetVersionNumber & " MSC"
-                SampleDto.SampleName = Dict.Item("SampleName").Trim.ToString
+                SampleDto.SampleName = Dict.Item("SampleName").Trim
                 SampleDetail.Add(SampleDto)
             Next
 
@@ -107,8 +107,7 @@ Partial Public Class LabResult_SampleCollection
         Try
 
 
-            Dim dtbilldetails As DataTable = New DataTable
-            dtbilldetails = New SampleCollectionBLL().GetBillDetailsByBillNos("", SubData, HttpContext.Current.Session("HoCode").ToString.Trim(), "", "N")
+            Dim dtbilldetails As DataTable = New SampleCollectionBLL().GetBillDetailsByBillNos("", SubData, HttpContext.Current.Session("HoCode").ToString.Trim(), "", "N")
             Dim filterrows As DataView
             Dim dtfiltered As DataTable
             ' With no bill rows, nothing is saved and an empty string is returned, the same as a

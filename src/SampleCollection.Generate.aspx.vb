@@ -31,12 +31,10 @@ Partial Class LabResult_SampleCollection
 
                 Dim tbl As DataTable
                 Dim tblOutletName As DataTable
-                Dim Nscode As String
 
                 If GroupWiseView = "N" Then
 
-                    Dim divCaption As New Table
-                    divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+                    Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
 
                     tbl = CType(ViewState("HeaderTable"), DataTable)
 
@@ -45,7 +43,7 @@ Partial Class LabResult_SampleCollection
                         Exit Sub
                     End If
 
-                    Dim chk5 As HtmlInputCheckBox
+                    Dim chk As HtmlInputCheckBox
 
 
                     Dim TotalCount As Double = Val(ViewState("TotalCount"))
@@ -54,10 +52,9 @@ Partial Class LabResult_SampleCollection
 
                         objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
 
-                        chk5 = New HtmlInputCheckBox
-                        chk5 = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+                        chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
 
-                        If chk5.Checked = True Then
+                        If chk.Checked = True Then
 
                             objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
                             objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
@@ -132,21 +129,18 @@ Partial Class LabResult_SampleCollection
 
                     Next
                 Else
-                    tblOutletName = New DataTable
-                    Nscode = hdnNSCode.Value.ToString()
                     tblOutletName = objBLL.GetBillDetailsByBillNos(hidbillno.Value, hidbmcslno.Value, Session("HoCode").ToString().Trim(), hdnNSCode.Value.ToString().TrimEnd(","c), "Y")
-                    Dim divCaption As New Table
-                    divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+                    Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
                     tbl = CType(ViewState("HeaderTable"), DataTable)
                     If IsNothing(tbl) Then
                         _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
                         Exit Sub
                     End If
-                    Dim chk5 As HtmlInputCheckBox
+                    Dim chk As HtmlInputCheckBox
                     Dim TotalCount As Double = Val(ViewState("TotalCount"))
                     For i As Integer = 1 To TotalCount - 1
-                        chk5 = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
-                        If (chk5.Checked = True) Then
+                        chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+                        If (chk.Checked = True) Then
 
                             If (CType(divCaption.FindControl("hdnsbgrptest_" & i), HtmlInputHidden).Value = "Y") Then
                                 Dim dr As DataRow
@@ -177,22 +171,22 @@ Partial Class LabResult_SampleCollection
                                     objDto.AppName = "LR"
                                     Select Case SampNoGenType
                                         Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
-                                            Dim samplech As String
-                                            samplech = ""
                                             Dim pdbarch As String
                                             pdbarch = ""
+                                            Dim samplech As String
+                                            samplech = ""
                                             If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
-                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
                                             End If
 
                                             If Not IsDBNull(dr("SMC_SAMPLECHAR")) Then
-                                                pdbarch = CStr(dr("SMC_SAMPLECHAR"))
+                                                samplech = CStr(dr("SMC_SAMPLECHAR"))
                                             End If
 
-                                            If samplech.Trim.Length > 0 Then
-                                                objDto.SampleNogenerationChar = samplech.Trim()
-                                            ElseIf pdbarch.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                            If pdbarch.Trim.Length > 0 Then
                                                 objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            ElseIf samplech.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = samplech.Trim()
                                             End If
                                         Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
                                             Dim pdbarch As String
@@ -212,14 +206,14 @@ Partial Class LabResult_SampleCollection
                                                 objDto.SampleNogenerationChar = samplech.Trim()
                                             End If
                                         Case Else
-                                            Dim samplech As String
-                                            samplech = ""
+                                            Dim pdbarch As String
+                                            pdbarch = ""
 
                                             If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
-                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
                                             End If
 
-                                            If samplech.Trim.Length > 0 Then
+                                            If pdbarch.Trim.Length > 0 Then
 
                                                 objDto.SampleNogenerationChar = dr("PDC_BARCODECHAR").Trim()
 
@@ -256,22 +250,22 @@ Partial Class LabResult_SampleCollection
                                     objDto.AppName = "LR"
                                     Select Case SampNoGenType
                                         Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
-                                            Dim samplech As String
-                                            samplech = ""
                                             Dim pdbarch As String
                                             pdbarch = ""
+                                            Dim samplech As String
+                                            samplech = ""
                                             If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
-                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
                                             End If
 
                                             If Not IsDBNull(dr("SMC_SAMPLECHAR")) Then
-                                                pdbarch = CStr(dr("SMC_SAMPLECHAR"))
+                                                samplech = CStr(dr("SMC_SAMPLECHAR"))
                                             End If
 
-                                            If samplech.Trim.Length > 0 Then
-                                                objDto.SampleNogenerationChar = samplech.Trim()
-                                            ElseIf pdbarch.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                            If pdbarch.Trim.Length > 0 Then
                                                 objDto.SampleNogenerationChar = pdbarch.Trim()
+                                            ElseIf samplech.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                                objDto.SampleNogenerationChar = samplech.Trim()
                                             End If
                                         Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
                                             Dim pdbarch As String
@@ -291,14 +285,14 @@ Partial Class LabResult_SampleCollection
                                                 objDto.SampleNogenerationChar = samplech.Trim()
                                             End If
                                         Case Else
-                                            Dim samplech As String
-                                            samplech = ""
+                                            Dim pdbarch As String
+                                            pdbarch = ""
 
                                             If Not IsDBNull(dr("PDC_BARCODECHAR")) Then
-                                                samplech = CStr(dr("PDC_BARCODECHAR"))
+                                                pdbarch = CStr(dr("PDC_BARCODECHAR"))
                                             End If
 
-                                            If samplech.Trim.Length > 0 Then
+                                            If pdbarch.Trim.Length > 0 Then
 
                                                 objDto.SampleNogenerationChar = dr("PDC_BARCODECHAR").Trim()
 
@@ -350,8 +344,7 @@ Partial Class LabResult_SampleCollection
     Private Function ValidatePage() As Boolean
         Dim empty As New ArrayList
         Dim tbl As DataTable
-        Dim divCaption As New Table
-        divCaption = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+        Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
         tbl = CType(ViewState("HeaderTable"), DataTable)
         If IsNothing(tbl) Then
             _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)

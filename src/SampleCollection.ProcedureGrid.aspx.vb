@@ -40,16 +40,16 @@ Partial Class LabResult_SampleCollection
         rw.Style.Add("background-color", "#e3e2e2")
         rw.TableSection = TableRowSection.TableHeader
 
-        Dim cll As New TableCell : cll.Style.Add("width", "4%") : cll.Text = "<b>Sl#</b>" : rw.Controls.Add(cll)
-        Dim cll8 As New TableCell : cll8.Style.Add("width", "10%") : cll8.Text = "<b>Sample</b>" : rw.Controls.Add(cll8)
-        Dim cll7 As New TableCell : cll7.Style.Add("width", "10%") : cll7.Text = "<b>Main</b>" : rw.Controls.Add(cll7)
-        Dim cell18 As New TableCell : cell18.Style.Add("width", "10%") : cell18.Text = "<b>Sub</b>" : rw.Controls.Add(cell18)
-        Dim cll9 As New TableCell : cll9.Style.Add("width", "3%") : cll9.Text = "<b>Outside <br/> Test</b>" : rw.Controls.Add(cll9)
-        Dim cll10 As New TableCell : cll10.Style.Add("width", "10%") : cll10.Text = "<b>Remarks</b>" : rw.Controls.Add(cll10)
-        Dim cll11 As New TableCell : cll11.Style.Add("width", "10%") : cll11.Text = "<b>Generate Sample#</b>" : rw.Controls.Add(cll11)
-        Dim cll6 As New TableCell : cll6.Style.Add("width", "10%") : cll6.Text = "<b>Duration</b>" : rw.Controls.Add(cll6)
-        Dim cll5 As New TableCell : cll5.Style.Add("width", "10%") : cll5.Text = "<b>Container</b>" : rw.Controls.Add(cll5)
-        Dim cll17 As New TableCell : cll17.Style.Add("width", "10%") : cll17.Text = "<b>Test Location</b>" : rw.Controls.Add(cll17)
+        Dim HeadSlno As New TableCell : HeadSlno.Style.Add("width", "4%") : HeadSlno.Text = "<b>Sl#</b>" : rw.Controls.Add(HeadSlno)
+        Dim HeadSample As New TableCell : HeadSample.Style.Add("width", "10%") : HeadSample.Text = "<b>Sample</b>" : rw.Controls.Add(HeadSample)
+        Dim HeadMain As New TableCell : HeadMain.Style.Add("width", "10%") : HeadMain.Text = "<b>Main</b>" : rw.Controls.Add(HeadMain)
+        Dim HeadSub As New TableCell : HeadSub.Style.Add("width", "10%") : HeadSub.Text = "<b>Sub</b>" : rw.Controls.Add(HeadSub)
+        Dim HeadOutside As New TableCell : HeadOutside.Style.Add("width", "3%") : HeadOutside.Text = "<b>Outside <br/> Test</b>" : rw.Controls.Add(HeadOutside)
+        Dim HeadRemarks As New TableCell : HeadRemarks.Style.Add("width", "10%") : HeadRemarks.Text = "<b>Remarks</b>" : rw.Controls.Add(HeadRemarks)
+        Dim HeadGenerate As New TableCell : HeadGenerate.Style.Add("width", "10%") : HeadGenerate.Text = "<b>Generate Sample#</b>" : rw.Controls.Add(HeadGenerate)
+        Dim HeadDuration As New TableCell : HeadDuration.Style.Add("width", "10%") : HeadDuration.Text = "<b>Duration</b>" : rw.Controls.Add(HeadDuration)
+        Dim HeadContainer As New TableCell : HeadContainer.Style.Add("width", "10%") : HeadContainer.Text = "<b>Container</b>" : rw.Controls.Add(HeadContainer)
+        Dim HeadLocation As New TableCell : HeadLocation.Style.Add("width", "10%") : HeadLocation.Text = "<b>Test Location</b>" : rw.Controls.Add(HeadLocation)
 
         Dim ShowOutside As Boolean = False
         Dim Count As Integer = New LabResultBLL().GetUserRightsCount(Session("HoCode"), Session("UserCode"), Session("UserName"), "LR", "S", "SHOW_OUTSIDE_SAMPLECOLLECT")
@@ -58,17 +58,17 @@ Partial Class LabResult_SampleCollection
         End If
 
         If ShowOutside = True Then
-            cll9.Visible = True
-            cll10.Visible = True
+            HeadOutside.Visible = True
+            HeadRemarks.Visible = True
         Else
-            cll9.Visible = False
-            cll10.Visible = False
+            HeadOutside.Visible = False
+            HeadRemarks.Visible = False
         End If
 
         If GroupWiseView = "Y" Then
-            cell18.Visible = False
+            HeadSub.Visible = False
         Else
-            cell18.Visible = True
+            HeadSub.Visible = True
         End If
 
         GroupTable.Controls.Add(rw)
@@ -84,7 +84,6 @@ Partial Class LabResult_SampleCollection
                     For i = 0 To DtBM.Rows.Count - 1
                         Dim ar_Pdcode As New ArrayList
                         Dim ar_PdScanned As New ArrayList
-                        ar_Pdcode.Clear()
                         Dim pdCodeExistCount As Integer = 1
                         Dim trr As New TableRow
 
@@ -123,10 +122,10 @@ Partial Class LabResult_SampleCollection
                                     LastVisitDt = dt.Rows(0)("vsd_date")
                                 End If
                             End If
-                            Dim BllBill As New PatientBLL()
-                            Dim Dt5 As DataTable = BllBill.GetPatientById(PTNO, "", "", "", "")
-                            If Not IsDBNull(Dt5.Rows(0)("DO_CODE")) Then
-                                DoctorMarked = Dt5.Rows(0)("DO_CODE")
+                            Dim BllPatient As New PatientBLL()
+                            Dim DtPatient As DataTable = BllPatient.GetPatientById(PTNO, "", "", "", "")
+                            If Not IsDBNull(DtPatient.Rows(0)("DO_CODE")) Then
+                                DoctorMarked = DtPatient.Rows(0)("DO_CODE")
                             End If
                         End If
                         Dim PtIPorOP As Object
@@ -173,11 +172,9 @@ Partial Class LabResult_SampleCollection
                         trr.Controls.Add(cellTreatment)
                         GroupTable.Controls.Add(trr)
 
-                        Dim DtTest As New DataTable
-                        Dim PdcCount As Integer = 0
+                        Dim DtTest As DataTable
                         Dim SamepdcodeMain As Integer = 0
                         Dim ar_PdcodeD As New ArrayList
-                        ar_PdcodeD.Clear()
                         DtTest = DtData.Select("BMC_SLNO=" & "'" & DtBM.Rows(i)("BMC_SLNO").ToString & "'").CopyToDataTable()
 
 
@@ -214,15 +211,15 @@ Partial Class LabResult_SampleCollection
                                 Dim CellSample As New TableCell
                                 CellSample.Style.Add("width", "10%")
                                 CellSample.Attributes.Add("valign", "top")
-                                Dim Lblcell_1 As New Label
+                                Dim LblSample As New Label
                                 Dim SampleValue As String = Dr("Sample").ToString()
                                 If SampleValue.Trim.Length > 10 Then
                                     SampleValue = Strings.Left(SampleValue, 10).Trim() + "..."
                                 End If
-                                Lblcell_1.Text = StrConv(SampleValue, VbStrConv.ProperCase)
-                                Lblcell_1.ID = "lblSample_" & CountSlNo
-                                Lblcell_1.Attributes.Add("title", Dr("Sample").ToString())
-                                CellSample.Controls.Add(Lblcell_1)
+                                LblSample.Text = StrConv(SampleValue, VbStrConv.ProperCase)
+                                LblSample.ID = "lblSample_" & CountSlNo
+                                LblSample.Attributes.Add("title", Dr("Sample").ToString())
+                                CellSample.Controls.Add(LblSample)
                                 TrCell.Controls.Add(CellSample)
 
                                 Dim CellMain As New TableCell
@@ -490,8 +487,6 @@ Partial Class LabResult_SampleCollection
 
                                 If tbxSample.Text = "" Then
                                     Dim id = hidTest.Value
-                                    Dim Selst = "[TSC_PDCODESUB]='" & id & "'"
-                                    Dim rows As DataRow() = DtTest.Select(Selst)
 
                                     If Not ar_PdcodeD.Contains(id) Then
                                         CheckSampleNo.Checked = True

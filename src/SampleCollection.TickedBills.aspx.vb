@@ -77,9 +77,9 @@ Partial Public Class LabResult_SampleCollection
         SampleCollectionString = New LabResultBLL().GetSampleCollectParam() 'for enable/disable based on Bill creation.
 
         If Not IsNothing(SampleCollectionString) Then
-            If Not IsNothing(BillSlnos.Trim().ToString()) Then
+            If Not IsNothing(BillSlnos.Trim()) Then
 
-                billno = BillSlnos.Trim().ToString()
+                billno = BillSlnos.Trim()
 
             End If
             Dim dtbilldetailsnew As DataTable = New SampleCollectionBLL().GetBillDetailsParam(billno, CStr(Session("HoCode")))
@@ -117,11 +117,11 @@ Partial Public Class LabResult_SampleCollection
     'To load procedure Name, Specimen,etc ...
     Private Sub LoadTest(Optional ByVal BillNo As String = "", Optional ByVal PtNo As String = "", Optional ByVal BsNo As String = "")
         Dim ObjSC As New SampleCollectionBLL
-        Dim script = ObjSC.ExecuteLabProcedure("", "")
+        ObjSC.ExecuteLabProcedure("", "")
         If BsNo <> "" Then
 
             If hdnNSCode.Value.Trim.Length = 0 Then FillProcedures()
-            GetBillDetailsByBillNo(BillNo.Trim().ToString(), BsNo, hdnNSCode.Value.ToString().TrimEnd(New Char(0) {","}))
+            GetBillDetailsByBillNo(BillNo.Trim(), BsNo, hdnNSCode.Value.TrimEnd(New Char(0) {","}))
         Else
 
             DrawTest(New DataTable(), Nothing)
@@ -133,13 +133,11 @@ Partial Public Class LabResult_SampleCollection
     Private Sub GetBillDetailsByBillNo(ByVal BillNo As String, Optional ByVal BillSlno As String = "", Optional ByVal PgCodes As String = "")
         Dim icurrent As Integer = 0
         Dim jcount As Integer
-        Dim icount As Integer = 0
         Dim _tempTable As New DataTable
         Dim MainName = ""
         Dim MainName2 = ""
         Dim tempName = ""
-        Dim tempName2 = ""
-        Dim blExpr = New SampleCollectionBLL
+        Dim ObjSC = New SampleCollectionBLL
         Dim _DvTest As DataView
         Dim dtNew As DataTable
         Dim logGenFn As GenFunction
@@ -149,11 +147,8 @@ Partial Public Class LabResult_SampleCollection
 
         Try
             Me._genFn.CheckSession()
-            Dim _currentTable As New DataTable
-
-            dtOut = New DataTable
-            _currentTable = blExpr.GetBillDetailsByBillNos(BillNo, BillSlno, Session("HoCode").ToString().Trim(), PgCodes, GroupWiseView)
-            dtOut = blExpr.GetBillDetailsByBillNos(BillNo, BillSlno, Session("HoCode").ToString().Trim(), PgCodes, "N")
+            Dim _currentTable As DataTable = ObjSC.GetBillDetailsByBillNos(BillNo, BillSlno, Session("HoCode").ToString().Trim(), PgCodes, GroupWiseView)
+            dtOut = ObjSC.GetBillDetailsByBillNos(BillNo, BillSlno, Session("HoCode").ToString().Trim(), PgCodes, "N")
             _currentTable.Columns.Add("calcduration")
             If _currentTable.Rows.Count > 0 Then
                 For icurrent = 0 To _currentTable.Rows.Count - 1
@@ -315,8 +310,6 @@ Partial Public Class LabResult_SampleCollection
 
             End If
 
-            icurrent = 0
-            icount = 0
         Catch ex As Exception
             logGenFn = New GenFunction
             logGenFn.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
