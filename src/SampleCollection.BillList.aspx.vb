@@ -12,11 +12,7 @@ Partial Public Class LabResult_SampleCollection
 
     Public Sub LoadBillDetails(Optional PatientNo As String = "", Optional ptcode As String = "", Optional pgcode As String = "", Optional NS_CODE As String = "", Optional Bmno As String = "", Optional ipop As String = "")
         Try
-            Dim sbSql As New Text.StringBuilder
             Dim strSearch As String = "", ConCatJoin As String = "", IPCount As Integer = 0, OPCount As Integer = 0
-            ConCatJoin = ""
-            IPCount = 0
-            OPCount = 0
             IPCount = Me.ViewState("IPCount")
             OPCount = Me.ViewState("OPCount")
             Dim ConCatIPOP As String = ""
@@ -187,9 +183,9 @@ Partial Public Class LabResult_SampleCollection
                     _genFn.RunScript(Me, "$('#" & RptBillDetails.Items(0).FindControl("chkItems").ClientID & "').click();", True)
                 End If
 
-                Dim mtchnt, vipCnt, ipCnt, opCnt, emrgCnt, hpCnt As Integer
+                Dim vvipCnt, vipCnt, ipCnt, opCnt, emrgCnt, hpCnt As Integer
                 If strFil.Trim.Length > 0 Then
-                    mtchnt = tdt.Select(strFil & " and [PTC_PTTYPE]='VV'").Count
+                    vvipCnt = tdt.Select(strFil & " and [PTC_PTTYPE]='VV'").Count
                     vipCnt = tdt.Select(strFil & " and [PTC_PTTYPE]='VI'").Count
                     ipCnt = tdt.Select(strFil & " and [OPIP] ='I'").Count
                     opCnt = tdt.Select(strFil & " and [OPIP] ='O'").Count
@@ -197,7 +193,7 @@ Partial Public Class LabResult_SampleCollection
                     hpCnt = tdt.Select(strFil & " and [TSC_URGENT] ='H'").Count
                     divtotReq.InnerText = tdt.Select(strFil).Count
                 Else
-                    mtchnt = tdt.Select("[PTC_PTTYPE]='VV'").Count
+                    vvipCnt = tdt.Select("[PTC_PTTYPE]='VV'").Count
                     hpCnt = tdt.Select("[TSC_URGENT]='H'").Count
                     ipCnt = tdt.Select("[OPIP] ='I'").Count
                     opCnt = tdt.Select("[OPIP] ='O'").Count
@@ -206,14 +202,14 @@ Partial Public Class LabResult_SampleCollection
                     divtotReq.InnerText = tdt.Select.Count
                 End If
                 VIPCount.InnerText = vipCnt
-                VVIPCount.InnerText = mtchnt
+                VVIPCount.InnerText = vvipCnt
                 HPCount.InnerText = hpCnt
                 DivIPCount.InnerText = ipCnt
                 DivOpCount.InnerText = opCnt
                 DivEmrgCount.InnerText = emrgCnt
 
 
-                divVvipReq.InnerText = mtchnt
+                divVvipReq.InnerText = vvipCnt
                 divVipreq.InnerText = vipCnt
                 divHpReq.InnerText = hpCnt
                 divIp.InnerText = ipCnt
@@ -262,22 +258,18 @@ Partial Public Class LabResult_SampleCollection
         Dim sb As String = ""
         activeInActive = ""
         ckecked = ""
-        sb = ""
-        activeInActive = ""
-        dtGroups = New DataTable
-        dtGroups.Clear()
         Dim i As Integer = 0
         Dim objProc As New LabResultBLL
 
         dtGroups = objProc.GetProcedureGroups(Request("Module"), Session("UserCode"))
 
-        Dim selectedNursinstns As String = Me.hdnNSCode.Value
+        Dim selectedGroups As String = Me.hdnNSCode.Value
         If dtGroups.Rows.Count > 0 Then
             sb = "<ul style='padding:0px;margin-top:0px;min-width:230px !important'><span style=""line-height: 18px;margin-left:0px;width:100%;box-sizing:border-box;margin-top: 0px;"" class='DocSelTitle'><input type='checkbox' id='ChkAll' runat='server' style='float: left;margin-right: 19px;'/>Change Procedure Groups</span> <img id='imgNurseClose' src='../Img/whiteclose.png' title='Close' class='BoxClose' style='background: rgb(100, 93, 93);opacity: unset;width: 14px;background: rgb(211, 71, 27);top:6px; height: 14px;padding:3px;margin-right: 0px;margin-top:18px;'>"
             sb = sb & "<div style='width:100%;box-sizing:border-box;max-height:265px;margin-bottom:5px;overflow-y:auto'>"
             For Each rw In dtGroups.Select("", "PGC_DESC")
-                If selectedNursinstns <> "" Then
-                    If selectedNursinstns.Contains(rw("PG_CODE").ToString) Then
+                If selectedGroups <> "" Then
+                    If selectedGroups.Contains(rw("PG_CODE").ToString) Then
                         activeInActive = " class='Active' "
                         ckecked = " checked='checked' "
                     Else
@@ -337,18 +329,12 @@ Partial Public Class LabResult_SampleCollection
 
 
     Public Sub FillNursingStation()
-        Dim _genFn As New GenFunction
-        Dim objpatient As LabResultBLL
-        Dim objnurseStations As New DataTable
+        Dim objnurseStations As DataTable
         Dim activeInActive, ckecked As String
         Dim sb As String = ""
         activeInActive = ""
         ckecked = ""
-        sb = ""
-        activeInActive = ""
-        objnurseStations.Clear()
         Dim i As Integer = 0
-        objpatient = New LabResultBLL
 
         objnurseStations = New LabResultBLL().GetNursingStationList("", Session("HoCode").ToString)
 
@@ -434,11 +420,9 @@ Partial Public Class LabResult_SampleCollection
 
     Public Sub LoadDetlRep()
         Dim bill As String = ""
-        Dim haschkd As String
         Dim billslno As String = ""
         Dim pt As String = ""
         Dim chars As Char() = {","}
-        haschkd = ""
 
         For i As Integer = 0 To RptBillDetails.Items.Count - 1
             If CType(RptBillDetails.Items(i).FindControl("chkItems"), HtmlControls.HtmlInputCheckBox).Checked = True Then

@@ -29,18 +29,17 @@ Partial Public Class LabResult_SampleCollection
         End If
         'get Lab Parameters from LABParameterSetting table
         Dim LabParamObj As New LabResultBLL
-        Dim LADParameterSett As LABParameterSettingDTO = New LABParameterSettingDTO
-        LADParameterSett = LabParamObj.GetLabParameter(CType(Session("HoCode"), String), LabOutlet)
+        Dim LabParameterSetting As LABParameterSettingDTO = LabParamObj.GetLabParameter(CType(Session("HoCode"), String), LabOutlet)
         ' When no parameter row is found, these public settings and the hidden diagnostic-center
         ' field are left unset.
-        If Not IsNothing(LADParameterSett) Then
-            With LADParameterSett
-                AcceptanceRequired = CType(.SCRequired, String)
-                WorkListRequired = CType(.WorkListRequired, String)
-                BarCodePopup = CType(.BacodeQtyFromProgroup, String)
-                GroupWiseView = CType(.GroupwiseView, String)
-                SampNoGenType = CType(.SampNoGenType, String)
-                hdnDiagnosticCenter.Value = CType(.DiagnosticCenter, String)
+        If Not IsNothing(LabParameterSetting) Then
+            With LabParameterSetting
+                AcceptanceRequired = .SCRequired
+                WorkListRequired = .WorkListRequired
+                BarCodePopup = .BacodeQtyFromProgroup
+                GroupWiseView = .GroupwiseView
+                SampNoGenType = .SampNoGenType
+                hdnDiagnosticCenter.Value = .DiagnosticCenter
             End With
         End If
         Dim SamplecollectionBLLObj As New SampleCollectionBLL()
@@ -49,7 +48,7 @@ Partial Public Class LabResult_SampleCollection
             ' The from date is today minus the configured number of days, so a setting of 3 gives
             ' a range from three days ago to today. The invariant culture keeps the dd/MM/yyyy
             ' format with slashes whatever the server culture is.
-            txtFdate.Value = DateTime.Now.AddDays(-If(IsNothing(LADParameterSett), 0, LADParameterSett.InterfaceFrmDateBeforeCrnDate)).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+            txtFdate.Value = DateTime.Now.AddDays(-If(IsNothing(LabParameterSetting), 0, LabParameterSetting.InterfaceFrmDateBeforeCrnDate)).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             txtTdate.Value = DateTime.Now.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             ' Procedures are filled only when no nursing station codes were posted in the hidden
             ' field.
@@ -234,8 +233,7 @@ Partial Public Class LabResult_SampleCollection
     ''' </summary>
     Private Sub LoadRights()
         Dim ObjMenuBll As New MenuBLL
-        Dim dtr As New DataTable
-        Dim Rights As New Text.StringBuilder
+        Dim dtr As DataTable
         Dim Mod_Code As String = ""
         dtr = ObjMenuBll.GetUserMenuData(CType(Session("HoCode"), String), CType(Session("UserCode"), String), CType(Session("UserName"), String), "LR", "S", Mod_Code)
         ViewState("Rights") = dtr
