@@ -34,7 +34,7 @@ Partial Class LabResult_SampleCollection
 
                 If GroupWiseView = "N" Then
 
-                    Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+                    Dim tblBillDetails As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
 
                     tbl = CType(ViewState("HeaderTable"), DataTable)
 
@@ -52,36 +52,36 @@ Partial Class LabResult_SampleCollection
 
                         objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
 
-                        chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+                        chk = DirectCast(tblBillDetails.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
 
                         If chk.Checked = True Then
 
-                            objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
-                            objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
-                            objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
-                            objDto.SubPdCode = DirectCast(divCaption.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value
+                            objDto.BillNo = DirectCast(tblBillDetails.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                            objDto.BillSlno = DirectCast(tblBillDetails.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                            objDto.MainPdCode = DirectCast(tblBillDetails.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                            objDto.SubPdCode = DirectCast(tblBillDetails.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value
 
                             objDto.UserCode = Session("UserCode").ToString().Trim()
                             objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
 
-                            objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
-                            objDto.BillCnt = DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value
+                            objDto.OriginalOuCode = DirectCast(tblBillDetails.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                            objDto.BillCnt = DirectCast(tblBillDetails.FindControl("hidbmccount_" & i), HtmlInputHidden).Value
                             objDto.Marked = "Y"
-                            If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                            If DirectCast(tblBillDetails.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
                                 objDto.OutsideTest = "Y"
-                                objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                                objDto.OutsideTestRemarks = DirectCast(tblBillDetails.FindControl("txtRemarks_" & i), HtmlTextArea).Value
                             Else
                                 objDto.OutsideTest = "N"
                                 objDto.OutsideTestRemarks = ""
 
                             End If
 
-                            If DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim().Length <= 0 Or DirectCast(divCaption.FindControl("txtlocation_" & i), HtmlInputText).Value.Trim().Length <= 0 Then
+                            If DirectCast(tblBillDetails.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim().Length <= 0 Or DirectCast(tblBillDetails.FindControl("txtlocation_" & i), HtmlInputText).Value.Trim().Length <= 0 Then
                                 _genFn.RunScript(Me, "ShowError('Warning','Test location cannot be blank ');", True)
-                                DirectCast(divCaption.FindControl("txtlocation_" & i), HtmlInputText).Focus()
+                                DirectCast(tblBillDetails.FindControl("txtlocation_" & i), HtmlInputText).Focus()
                                 Exit Sub
                             Else
-                                objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+                                objDto.DestinationOutlet = DirectCast(tblBillDetails.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
                             End If
 
                             objDto.UserDomainName = Environment.UserDomainName
@@ -92,29 +92,29 @@ Partial Class LabResult_SampleCollection
 
                                 Case "T" '''''''''''' IF TEST CAPTION OPTION SELECTED''''''''''''''''''
 
-                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
-                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
-                                    ElseIf DirectCast(divCaption.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
-                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    If DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+                                        objDto.SampleNogenerationChar = DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    ElseIf DirectCast(tblBillDetails.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then  '''''''''''' IF SAMPLE TYPE CODE IS EMPTY ITEM
+                                        objDto.SampleNogenerationChar = DirectCast(tblBillDetails.FindControl("hidSampleTypeChar_" & i), HtmlInputHidden).Value.Trim()
                                     End If
 
                                     Exit Select
 
                                 Case "N"  '''''''''''' IF TEST PRO GROUP OPTION SELECTED ''''''''''''''''
 
-                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
-                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
-                                    ElseIf DirectCast(divCaption.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then   '''''''''' IF PRO GROUP CODE IS EMPTY ITEM
-                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim()
+                                    If DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+                                        objDto.SampleNogenerationChar = DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+                                    ElseIf DirectCast(tblBillDetails.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim.Length > 0 Then   '''''''''' IF PRO GROUP CODE IS EMPTY ITEM
+                                        objDto.SampleNogenerationChar = DirectCast(tblBillDetails.FindControl("hidProgroupChar_" & i), HtmlInputHidden).Value.Trim()
                                     End If
 
                                     Exit Select
 
                                 Case Else
 
-                                    If DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
+                                    If DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim().Length > 0 Then
 
-                                        objDto.SampleNogenerationChar = DirectCast(divCaption.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
+                                        objDto.SampleNogenerationChar = DirectCast(tblBillDetails.FindControl("hidBarcodeChar_" & i), HtmlInputHidden).Value.Trim()
 
                                     End If
 
@@ -130,7 +130,7 @@ Partial Class LabResult_SampleCollection
                     Next
                 Else
                     tblOutletName = objBLL.GetBillDetailsByBillNos(hidbillno.Value, hidbmcslno.Value, Session("HoCode").ToString().Trim(), hdnNSCode.Value.ToString().TrimEnd(","c), "Y")
-                    Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+                    Dim tblBillDetails As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
                     tbl = CType(ViewState("HeaderTable"), DataTable)
                     If IsNothing(tbl) Then
                         _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
@@ -139,32 +139,32 @@ Partial Class LabResult_SampleCollection
                     Dim chk As HtmlInputCheckBox
                     Dim TotalCount As Double = Val(ViewState("TotalCount"))
                     For i As Integer = 1 To TotalCount - 1
-                        chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+                        chk = DirectCast(tblBillDetails.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
                         If (chk.Checked = True) Then
 
-                            If (CType(divCaption.FindControl("hdnsbgrptest_" & i), HtmlInputHidden).Value = "Y") Then
+                            If (CType(tblBillDetails.FindControl("hdnsbgrptest_" & i), HtmlInputHidden).Value = "Y") Then
                                 Dim dr As DataRow
-                                For Each dr In tblOutletName.Select("[TSC_MAIN_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidpdcodemn_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "'")
+                                For Each dr In tblOutletName.Select("[TSC_MAIN_PDCODESUB]='" & DirectCast(tblBillDetails.FindControl("hidpdcodemn_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(tblBillDetails.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(tblBillDetails.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "'")
                                     objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
-                                    objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
-                                    objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
-                                    objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                                    objDto.BillNo = DirectCast(tblBillDetails.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                                    objDto.BillSlno = DirectCast(tblBillDetails.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                                    objDto.MainPdCode = DirectCast(tblBillDetails.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
                                     objDto.SubPdCode = dr("TSC_PDCODESUB")
 
                                     objDto.UserCode = Session("UserCode").ToString().Trim()
                                     objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
 
-                                    objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                                    objDto.OriginalOuCode = DirectCast(tblBillDetails.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
                                     objDto.BillCnt = dr("BMC_CNT")
-                                    If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                                    If DirectCast(tblBillDetails.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
                                         objDto.OutsideTest = "Y"
-                                        objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                                        objDto.OutsideTestRemarks = DirectCast(tblBillDetails.FindControl("txtRemarks_" & i), HtmlTextArea).Value
                                     Else
                                         objDto.OutsideTest = "N"
                                         objDto.OutsideTestRemarks = ""
 
                                     End If
-                                    objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+                                    objDto.DestinationOutlet = DirectCast(tblBillDetails.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
 
                                     objDto.UserDomainName = Environment.UserDomainName
                                     objDto.MachineName = _genFn.GetClientIPAddress()
@@ -223,27 +223,27 @@ Partial Class LabResult_SampleCollection
                                 Next
                             Else
                                 Dim dr As DataRow
-                                For Each dr In tblOutletName.Select("[TSC_PDCODESUB]='" & DirectCast(divCaption.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_CNT]='" & DirectCast(divCaption.FindControl("hidbmccount_" & i), HtmlInputHidden).Value & "'")
+                                For Each dr In tblOutletName.Select("[TSC_PDCODESUB]='" & DirectCast(tblBillDetails.FindControl("hidsubpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_SLNO]='" & DirectCast(tblBillDetails.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value & "' AND [PD_CODE]='" & DirectCast(tblBillDetails.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value & "' AND [BMC_CNT]='" & DirectCast(tblBillDetails.FindControl("hidbmccount_" & i), HtmlInputHidden).Value & "'")
                                     objDto = New SampleCollectionDto() 'object for sending objlist while activity generating.
-                                    objDto.BillNo = DirectCast(divCaption.FindControl("hidbmno_" & i), HtmlInputHidden).Value
-                                    objDto.BillSlno = DirectCast(divCaption.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
-                                    objDto.MainPdCode = DirectCast(divCaption.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
+                                    objDto.BillNo = DirectCast(tblBillDetails.FindControl("hidbmno_" & i), HtmlInputHidden).Value
+                                    objDto.BillSlno = DirectCast(tblBillDetails.FindControl("hidbmc_slno_" & i), HtmlInputHidden).Value
+                                    objDto.MainPdCode = DirectCast(tblBillDetails.FindControl("hidMainpdcode_" & i), HtmlInputHidden).Value
                                     objDto.SubPdCode = dr("TSC_PDCODESUB")
 
                                     objDto.UserCode = Session("UserCode").ToString().Trim()
                                     objDto.MultiHospitalCode = Session("HoCode").ToString().Trim()
 
-                                    objDto.OriginalOuCode = DirectCast(divCaption.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
+                                    objDto.OriginalOuCode = DirectCast(tblBillDetails.FindControl("hidOuCode_" & i), HtmlInputHidden).Value
                                     objDto.BillCnt = dr("BMC_CNT")
-                                    If DirectCast(divCaption.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
+                                    If DirectCast(tblBillDetails.FindControl("chkoutTest_" & i), HtmlInputCheckBox).Checked Then
                                         objDto.OutsideTest = "Y"
-                                        objDto.OutsideTestRemarks = DirectCast(divCaption.FindControl("txtRemarks_" & i), HtmlTextArea).Value
+                                        objDto.OutsideTestRemarks = DirectCast(tblBillDetails.FindControl("txtRemarks_" & i), HtmlTextArea).Value
                                     Else
                                         objDto.OutsideTest = "N"
                                         objDto.OutsideTestRemarks = ""
 
                                     End If
-                                    objDto.DestinationOutlet = DirectCast(divCaption.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
+                                    objDto.DestinationOutlet = DirectCast(tblBillDetails.FindControl("hidLocation_" & i), HtmlInputHidden).Value.Trim()
 
                                     objDto.UserDomainName = Environment.UserDomainName
                                     objDto.MachineName = _genFn.GetClientIPAddress()
@@ -344,7 +344,7 @@ Partial Class LabResult_SampleCollection
     Private Function ValidatePage() As Boolean
         Dim empty As New ArrayList
         Dim tbl As DataTable
-        Dim divCaption As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
+        Dim tblBillDetails As Table = DirectCast(plhtests.FindControl("tblBillDetails"), Table)
         tbl = CType(ViewState("HeaderTable"), DataTable)
         If IsNothing(tbl) Then
             _genFn.RunScript(Me, "ShowError('Warning','No selection found');", False)
@@ -356,7 +356,7 @@ Partial Class LabResult_SampleCollection
 
         For i As Integer = 1 To TotalCount - 1
 
-            chk = DirectCast(divCaption.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
+            chk = DirectCast(tblBillDetails.FindControl("ChkGenSlno_" & i), HtmlInputCheckBox)
 
             If (chk.Checked = False) Then
                 empty.Add(1)
